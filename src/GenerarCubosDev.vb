@@ -1,0 +1,428 @@
+Imports DevExpress.XtraSplashScreen
+Partial Public Module GenerarCubosDev
+    Dim sqlCubo As String
+
+    Public Function PopulateRecordsetNew2017() As Boolean
+        Dim bRes As Boolean = True
+
+        Dim dimensionesV As String = ""
+        If VarCubo.VarCuboV <> "" Then dimensionesV &= VarCubo.VarCuboV & ","
+
+        Dim dimensionesH As String = ""
+        If VarCubo.VarCuboH <> "" Then dimensionesH &= VarCubo.VarCuboH & ","
+
+        Dim dimensionesF As String = ""
+        If VarCubo.VarCuboF <> "" Then dimensionesF &= VarCubo.VarCuboF & ","
+
+        Dim dimensiones As String = ""
+        dimensiones = dimensionesV & dimensionesH & dimensionesF
+        If dimensiones <> "" Then dimensiones = Left(dimensiones, Len(dimensiones) - 1)
+        Dim camposDimension As Object
+
+        camposDimension = Split(dimensiones, ",")
+        SelectG = ""
+        GroupG = ""
+        ContruirSqlFromDimensiones(camposDimension)
+
+        WhereG = ""
+        WhereGSinModelo = ""
+        WhereGModelo = ""
+        ConstruirWhereFromFiltros()
+        selProducto = ""
+        selProducto = CalcularTablaProducto()
+
+        'Tabla de targets Va en Producto para optimizar filtrado por COMPETITOR
+        Dim sqlTargets As String = ""
+        sqlTargets = sqlTargets & "select DISTINCT COD_PAIS as PAIS_TAR,FECHA as FECHA_TAR,PRO_ID as PRO_ID_TAR into #tar from PROMOCIONES_TARGETS "
+        sqlTargets = sqlTargets & " where COD_PAIS IN (" & VarProducto.Var_Pais & ") " & vbTab & "AND "
+        sqlTargets = sqlTargets & " FECHA BETWEEN '" & VarConsultas.FechaDesdeFormat2 & "' AND '" & VarConsultas.FechaHastaFormat2 & "' "
+        sqlTargets = sqlTargets & " And TARGET in (" & VarProducto.Var_Targets & ") "
+        'Tabla de camios ed moneda se va en cubo
+        Dim SqlCambioMoneda As String = ""
+        If inPounds = True Then
+            SqlCambioMoneda = SqlCambioMoneda & "SELECT PAIS as PAIS_CM,MONEDA AS MONEDA_CM,FECHA   AS FECHA_CM,CAMBIO_MONEDA into #cm FROM Info_CAMBIO_MONEDA2 "
+            SqlCambioMoneda = SqlCambioMoneda & " UNION"
+            SqlCambioMoneda = SqlCambioMoneda & " SELECT COD_PAIS as PAIS_CM,'EURO' AS MONEDA_CM,FECHA   AS FECHA_CM,1 CAMBIO_MONEDA FROM Paises,(select distinct fecha from Info_Cambio_Moneda2) a"
+            SqlCambioMoneda = SqlCambioMoneda & " where COD_PAIS not in (select distinct PAIS from Info_CAMBIO_MONEDA2) "
+        Else
+            SqlCambioMoneda = SqlCambioMoneda & "SELECT COD_PAIS as PAIS_CM,'EURO' AS MONEDA_CM,FECHA   AS FECHA_CM,1 CAMBIO_MONEDA into #cm FROM Paises,(select distinct fecha from Info_Cambio_Moneda2) a "
+        End If
+
+        '**********Construyo Sql de SELECT del cubo 
+        If inPounds = True Then
+            sqlCubo = "SELECT case M.pais when 'GB' then 'GB (£)' else M.PAIS end as pais,"
+        Else
+            sqlCubo = "SELECT case M.pais when 'GB' then 'GB (€)' else M.PAIS end as pais,"
+        End If
+
+        sqlCubo = sqlCubo & SelectG
+
+        sqlCubo = sqlCubo & "str(year(M.fecha)) as strAnio,"
+        sqlCubo = sqlCubo & " strMes=CASE Month(M.fecha) WHEN 1 THEN '01.January' WHEN 2 THEN '02.February' WHEN 3 THEN '03.March'"
+        sqlCubo = sqlCubo & " WHEN 4 THEN '04.April' WHEN 5 THEN '05.May' WHEN 6 THEN '06.June' WHEN 7 THEN '07.July' WHEN 8 THEN '08.August'"
+        sqlCubo = sqlCubo & " WHEN 9 THEN '09.September' WHEN 10 THEN '10.October' WHEN 11 THEN '11.November' ELSE '12.December' END,"
+        sqlCubo = sqlCubo & "DATEADD(HH,5,CONVERT(DATETIME,RIGHT('0000'+CONVERT(VARCHAR(4),YEAR(FECHA)),4) + RIGHT('00'+CONVERT(VARCHAR(2),MONTH(FECHA)),2) + '01')) AS fecha,"
+        sqlCubo = sqlCubo & "SUM(MAT) AS mat,"
+        sqlCubo = sqlCubo & "ROUND(SUM(M.PRECIO*strCAMBIOMONEDAstrMAT*1.0) ,2) AS precio,"
+
+        If is_Benefit() Or is_Effort() Or is_Dealer() Or is_anyPROMO(False) Or is_anyPROMO_BRAND(False) Or is_anyPROMO_DEALER(False) Or is_anyPROMO_TAXES(False) Or is_anyGroupPROMO(False) Or is_APB_TAX_excl() Or is_Other_Contrib() Or is_Promotions_Tax_excl() Then
+            ' Preparo las fórmulas de Benefit/Effort para que usen el campo precio("TOT.PRECIO"), el cubo siempre va agrupado
+            sqlCubo += ConstruirSELECT_Benefit_Effort_PPAL_byTipo() ' Construccion de Select principal de Benefit /Effort
+        End If
+
+        If is_CC_Range = True Then
+            Dim Impfx As String
+            Impfx = FillSqlTramos("CC", o_interval, "", "")
+            If Impfx = "" Then
+                MsgBox("No sections of CC", MsgBoxStyle.Exclamation, "360 Analyzer Tool")
+                bRes = False
+                Exit Function
+            Else
+                sqlCubo = sqlCubo & Impfx & ","
+                GroupG = GroupG & Impfx.Replace("trCCAg=", "") + ","
+            End If
+        End If
+
+        If is_CV_Range = True Then
+            Dim Impfx As String
+            Impfx = FillSqlTramos("CV", o_interval, "", "")
+            If Impfx = "" Then
+                MsgBox("No sections of CV", MsgBoxStyle.Exclamation, "360 Analyzer Tool")
+                bRes = False
+                Exit Function
+            Else
+                sqlCubo = sqlCubo & Impfx & ","
+                GroupG = GroupG & Impfx.Replace("trCVAg=", "") + ","
+            End If
+        End If
+
+        If is_Co2_Range = True Then
+            Dim Impfx As String
+            Impfx = FillSqlTramos("CO2", o_interval, "", "")
+            If Impfx = "" Then
+                MsgBox("No sections of Co2", MsgBoxStyle.Exclamation, "360 Analyzer Tool")
+                bRes = False
+                Exit Function
+            Else
+                sqlCubo = sqlCubo & Impfx & ","
+                GroupG = GroupG & Impfx.Replace("trCo2Ag=", "") + ","
+            End If
+        End If
+
+        If is_Price_Range = True Then
+            Dim Impfx As String
+            Impfx = FillSqlTramos("PRICE", o_interval, "", "")
+            If Impfx = "" Then
+                MsgBox("No sections of Price", MsgBoxStyle.Exclamation, "360 Analyzer Tool")
+                bRes = False
+                Exit Function
+            Else
+                sqlCubo = sqlCubo & Impfx & ","
+                GroupG = GroupG & Impfx.Replace("trPrecioAg=", "") + ","
+            End If
+        End If
+
+        If is_MARFIX() Then sqlCubo &= "CASE WHEN SUM(M.MARFIX) is not null then SUM(M.MARFIX*strCAMBIOMONEDAstrMAT*1.0) else 0 end AS MARFIX,"
+
+        If is_MARVAR() Then sqlCubo &= "CASE WHEN SUM(M.MARVAR) is not null then SUM(M.MARVAR*strCAMBIOMONEDAstrMAT*1.0) else 0 end AS MARVAR,"
+
+        If is_MSDSC() Or is_MSDSC_percent() Or is_MSDSC_Price() Then sqlCubo &= "CASE WHEN SUM(M.MSDSC) is not null then SUM(M.MSDSC*strCAMBIOMONEDAstrMAT*1.0) else 0 end AS MSDSC,"
+
+        If is_MSBEST() Or is_MSBEST_percent() Or is_MSBEST_Price() Then sqlCubo &= "CASE WHEN SUM(M.MSBEST) is not null then SUM(M.MSBEST*strCAMBIOMONEDAstrMAT*1.0) else 0 end AS MSBEST,"
+
+        'Pongo CAMBIOMONEDA o EURO para los Importes en Moneda local
+        If inPounds = True Then
+            sqlCubo = sqlCubo.Replace("strCAMBIOMONEDAstr", "CAMBIO_MONEDA*")
+        Else
+            sqlCubo = sqlCubo.Replace("strCAMBIOMONEDAstr", "")
+        End If
+
+        'Por anonimizar Marketing Name y Version, suprimo las "," siguientes que estan en el SELECT para que no pondría , seguida de FROM "...,FROM", me cargaria el SQL
+        If sqlCubo.Substring(sqlCubo.Length - 1, 1) = "," Then
+            sqlCubo = sqlCubo.Substring(0, sqlCubo.Length - 1)
+        End If
+
+        '****Fin construyo Select cubo
+
+        Dim bCdn As Boolean = ContieneMarketName(camposDimension)
+        Dim Sql As String = ""
+        Dim SqlPromo As String = ""
+        Dim SqlMysteryShopping As String = ""
+
+        If VarProducto.Var_Pais.Contains("CR") Then
+            Sql &= "Select * into #m from (select PAIS,ID,FECHA,"
+            Sql &= "CASE PAIS WHEN 'CR' THEN (CASE marca WHEN 'JALBEREX' THEN 'RSM' ELSE marca END) ELSE marca END AS marca, "
+            Sql &= "CASE PAIS WHEN 'CR' THEN cr.modeloLocal ELSE modelo END AS MODELO,"
+        Else
+            Sql &= "select PAIS,ID,FECHA,"
+            Sql &= "MARCA,MODELO,"
+        End If
+        Sql &= "MODELYEAR,BODYTYPE,PLAZAS,FUEL,CO2,TRACCION,CAMBIO,CV,CC,NPTAS,NUM_VELOCIDADES,ACABADOS,VERSION,"
+        If UserInfo.accessCanales Then
+            Sql &= "CANAL,"
+        End If
+        If is_Advertised() Then
+            Sql &= "PUBLI=CASE WHEN PUBLI=1 then 'Yes' else 'No' end,"
+        End If
+
+        Sql &= "Avg(PRECIO) AS PRECIO,AVG(MAT) AS MAT,"
+
+        Dim SqlAcum As String = ""
+        SqlAcum &= "SUM(AFSAL_XXX) AS AFSAL_XXX,SUM(BONUS_XXX) AS BONUS_XXX,SUM(DEMO_XXX) AS DEMO_XXX,SUM(DSC_XXX) AS DSC_XXX,"
+        SqlAcum &= "SUM(EXTRA_XXX) AS EXTRA_XXX,SUM(FINAN_XXX) AS FINAN_XXX,SUM(GOVMT_XXX) AS GOVMT_XXX,SUM(INS_XXX) AS INS_XXX,"
+        SqlAcum &= "SUM(LEAS_XXX) AS LEAS_XXX,SUM(MARFIX_XXX) AS MARFIX_XXX,SUM(MARVAR_XXX) AS MARVAR_XXX,SUM(MSBEST_XXX) AS MSBEST_XXX,"
+        SqlAcum &= "SUM(MSDSC_XXX) AS MSDSC_XXX,SUM(OFFER_XXX) AS OFFER_XXX,SUM(PRICE_XXX) AS PRICE_XXX,SUM(RGALL_XXX) AS RGALL_XXX,"
+        SqlAcum &= "SUM(SCRAP_XXX) AS SCRAP_XXX,SUM(STOCK_XXX) AS STOCK_XXX,SUM(TEST_XXX) AS TEST_XXX,SUM(TRADN_XXX) AS TRADN_XXX,"
+
+        If is_Benefit() Or is_Effort() Or is_anyPROMO(False) Or is_anyGroupPROMO(False) Or is_MARFIX() Or is_MARVAR() Or is_MSBEST() Or is_MSDSC() Or is_MSBEST_percent() Or is_MSBEST_Price() Or is_MSDSC_percent() Or is_MSDSC_Price() Or is_APB_TAX_excl() Or is_Other_Contrib() Then Sql &= SqlAcum.Replace("_XXX", "")
+
+        If is_Brand() Or is_anyPROMO_BRAND(False) Or is_APB_TAX_excl() Or is_Other_Contrib() Or is_Promotions_Tax_excl() Then Sql &= SqlAcum.Replace("_XXX", "_B")
+
+        If is_Dealer() Or is_anyPROMO_DEALER(False) Or is_APB_TAX_excl() Or is_Other_Contrib() Or is_Promotions_Tax_excl() Then Sql &= SqlAcum.Replace("_XXX", "_D")
+
+        If is_Taxes() Or is_anyPROMO_TAXES(False) Or is_APB_TAX_excl() Or is_Other_Contrib() Or is_Promotions_Tax_excl() Then Sql &= SqlAcum.Replace("_XXX", "_T")
+
+        ' Por anonimizar Marketing Name y Version, suprimo las "," siguientes que estan en el SELECT para que no pondría , seguida de FROM "...,FROM", me cargaria el SQL
+        If Sql.Substring(Sql.Length - 1, 1) = "," Then
+            Sql = Sql.Substring(0, Sql.Length - 1)
+        End If
+
+        If is_MysteryShopping() And UserInfo.accessMysteryShopping <> "%" Then
+            If UserInfo.accessMysteryShopping = "Sin acceso" Then
+                DevExpress.XtraSplashScreen.SplashScreenManager.CloseForm(False)
+                MsgBox("User have no access to Mystery Shopping promotions.", MsgBoxStyle.Information, "360 Analyzer Tool")
+                bRes = False
+                Exit Function
+            Else
+                '*Tabla para Mystery Shooping 
+
+                SqlMysteryShopping = "SELECT distinct COUNTRY as PAISMS,PRO_ID,DATE_PLAN as FECHAMS into #tempMS from Info_MysteryShopping "
+                'Filtro de Targets
+                If VarProducto.Var_Targets <> "" Then
+                    SqlMysteryShopping = SqlMysteryShopping & ", #tar TAR "
+                    SqlMysteryShopping = SqlMysteryShopping & " WHERE Country=PAIS_TAR AND Date_plan=FECHA_TAR And PRO_ID=PRO_ID_TAR And"
+                Else
+                    SqlMysteryShopping = SqlMysteryShopping & " WHERE "
+                End If
+                'Fin Filtro de Targets
+                SqlMysteryShopping = SqlMysteryShopping & " COUNTRY IN ( " & VarProducto.Var_Pais & ") and Date_Plan BETWEEN '" & VarConsultas.FechaDesdeFormat2 & "' AND '" & VarConsultas.FechaHastaFormat2 & "' " & ConstruirWhereMysteryShopping(UserInfo.accessMysteryShopping) & " "
+
+                If bCdn = True Or VarProducto.Var_Pais.Contains("CR") Then
+                    If bCdn = True Then
+                        If VarProducto.Var_Pais.Contains("CR") Then
+                            SqlPromo = Sql & ",cm.MARKET_NAME FROM (SELECT P.* FROM " & UserInfo.tablaPromociones & " P "
+                        Else
+                            SqlPromo = Sql & ",cm.MARKET_NAME into #m FROM (SELECT P.* FROM " & UserInfo.tablaPromociones & " P "
+                        End If
+                    Else
+                        If VarProducto.Var_Pais.Contains("CR") Then
+                            SqlPromo = Sql & " FROM (SELECT P.* FROM " & UserInfo.tablaPromociones & " P "
+                        Else
+                            SqlPromo = Sql & " into #m FROM (SELECT P.* FROM " & UserInfo.tablaPromociones & " P "
+                        End If
+                    End If
+                Else
+                    If VarProducto.Var_Pais.Contains("CR") Then
+                        SqlPromo = Sql & " FROM (SELECT P.* FROM " & UserInfo.tablaPromociones & " P "
+                    Else
+                        SqlPromo = Sql & " into #m FROM (SELECT P.* FROM " & UserInfo.tablaPromociones & " P "
+                    End If
+                End If
+
+                'Filtro de Targets
+                If VarProducto.Var_Targets <> "" Then
+                    SqlPromo = SqlPromo & ", #tar TAR "
+                    SqlPromo = SqlPromo & " WHERE PAIS=PAIS_TAR AND FECHA=FECHA_TAR And PRO_ID=PRO_ID_TAR And"
+                Else
+                    SqlPromo = SqlPromo & " WHERE "
+                End If
+                'Fin Filtro de Targets
+                SqlPromo = SqlPromo & " PUBLI IN(" & strPubli & ") AND PAIS  IN( " & VarProducto.Var_Pais & ") AND FECHA BETWEEN '" & VarConsultas.FechaDesdeFormat2 & "' AND '" & VarConsultas.FechaHastaFormat2 & "' AND (P.MSDSC IS NULL AND P.MSBEST IS NULL) AND " & UserInfo.segmentoColumn & " IN (SELECT SEGMENTO FROM dbo.usrSegmentos WHERE iduser='" & Replace(UserInfo.IdUser, "'", "''") & "' "
+                If VarProducto.Var_Segmento <> "" Then SqlPromo = SqlPromo & " and SEGMENTO in (" & VarProducto.Var_Segmento & ") "
+                SqlPromo = SqlPromo & ") "
+
+                If VarProducto.Var_Pais.Contains("CR") Then SqlPromo &= WhereGSinModelo Else SqlPromo &= WhereG
+
+                SqlPromo = SqlPromo & " UNION ALL SELECT P.* FROM " & UserInfo.tablaPromociones & " P, " & "#tempMS" & " MS WHERE PUBLI IN(" & strPubli & ") AND PAIS  IN( " & VarProducto.Var_Pais & ") AND FECHA BETWEEN '" & VarConsultas.FechaDesdeFormat2 & "' AND '" & VarConsultas.FechaHastaFormat2 & "' AND (P.PRO_ID = MS.PRO_ID And P.PAIS = MS.PAISMS And P.FECHA = MS.FECHAMS AND (P.MSDSC IS NOT NULL OR P.MSBEST IS NOT NULL)) AND " & UserInfo.segmentoColumn & " IN (SELECT SEGMENTO FROM dbo.usrSegmentos WHERE iduser='" & Replace(UserInfo.IdUser, "'", "''") & "' "
+                If VarProducto.Var_Segmento <> "" Then SqlPromo = SqlPromo & " and SEGMENTO in (" & VarProducto.Var_Segmento & ") "
+                SqlPromo = SqlPromo & ") "
+
+                If VarProducto.Var_Pais.Contains("CR") Then SqlPromo &= WhereGSinModelo Else SqlPromo &= WhereG
+
+                SqlPromo = SqlPromo & ") P "
+                If VarProducto.Var_Pais.Contains("CR") Then
+                    If bCdn = True Then
+                        SqlPromo &= "LEFT JOIN promosim_zaltemex.dbo.conf_CODMODELS cm "
+                        SqlPromo &= "ON cm.MAKE = marca AND cm.MODEL = modelo "
+                    End If
+                    SqlPromo &= "left join #AliasCR cr on cr.MAKE = marca and cr.MODEL = modelo "
+                End If
+            End If
+        Else
+
+            If bCdn = True Or VarProducto.Var_Pais.Contains("CR") Then
+                If bCdn = True Then
+                    If VarProducto.Var_Pais.Contains("CR") Then
+                        SqlPromo = Sql & ",cm.MARKET_NAME from " & UserInfo.tablaPromociones & " P "
+                    Else
+                        SqlPromo = Sql & ",cm.MARKET_NAME into #m from " & UserInfo.tablaPromociones & " P "
+                    End If
+
+                    SqlPromo &= "LEFT JOIN promosim_zaltemex.dbo.conf_CODMODELS cm "
+                    SqlPromo &= "ON cm.MAKE = marca AND cm.MODEL = modelo "
+
+                    If VarProducto.Var_Pais.Contains("CR") Then
+                        SqlPromo &= "left join #AliasCR cr on cr.MAKE = marca and cr.MODEL = modelo "
+                    End If
+                Else
+                    If VarProducto.Var_Pais.Contains("CR") Then
+                        SqlPromo = Sql & " from " & UserInfo.tablaPromociones & " P "
+                        SqlPromo &= "left join #AliasCR cr on cr.MAKE = marca and cr.MODEL = modelo "
+                    Else
+                        SqlPromo = Sql & " into #m from " & UserInfo.tablaPromociones & " P "
+                    End If
+                End If
+            Else
+                If VarProducto.Var_Pais.Contains("CR") Then
+                    SqlPromo = Sql & " from " & UserInfo.tablaPromociones & " P "
+                Else
+                    SqlPromo = Sql & " into #m from " & UserInfo.tablaPromociones & " P "
+                End If
+            End If
+
+            'Filtro de Targets
+            If VarProducto.Var_Targets <> "" Then
+                SqlPromo = SqlPromo & ", #tar TAR "
+                SqlPromo = SqlPromo & " WHERE PAIS=PAIS_TAR AND FECHA=FECHA_TAR And PRO_ID=PRO_ID_TAR And"
+            Else
+                SqlPromo = SqlPromo & " WHERE "
+            End If
+            'Fin Filtro de Targets
+            SqlPromo = SqlPromo & " PUBLI In(" & strPubli & ") And PAIS In( " & VarProducto.Var_Pais & ") "
+            SqlPromo = SqlPromo & "And FECHA BETWEEN '" & VarConsultas.FechaDesdeFormat2 & "' AND '" & VarConsultas.FechaHastaFormat2 & "' "
+            SqlPromo = SqlPromo & "AND " & UserInfo.segmentoColumn & " IN (SELECT SEGMENTO FROM dbo.usrSegmentos where iduser='" & Replace(UserInfo.IdUser, "'", "''") & "' "
+            If VarProducto.Var_Segmento <> "" Then SqlPromo = SqlPromo & " and SEGMENTO in (" & VarProducto.Var_Segmento & ") "
+            SqlPromo = SqlPromo & ") "
+            If VarProducto.Var_Pais.Contains("CR") Then SqlPromo &= WhereGSinModelo Else SqlPromo &= WhereG
+
+            '************************ FIN DE NO MYSTERY SHOPPING  *********************************************************************************
+        End If
+
+
+        'Usuarios sin acceso a Campaigns
+        If VarProducto.Var_Channels <> "" Then
+            SqlPromo &= " and CANAL in (" & VarProducto.Var_Channels & ") "
+        End If
+
+
+        SqlPromo = SqlPromo & "group by PAIS,ID,FECHA,"
+        If VarProducto.Var_Pais.Contains("CR") Then
+            SqlPromo &= "CASE PAIS WHEN 'CR' THEN ( CASE marca WHEN 'JALBEREX' THEN 'RSM' ELSE marca END ) ELSE marca END, "
+            SqlPromo &= "CASE PAIS WHEN 'CR' THEN cr.modeloLocal ELSE modelo END,"
+        Else
+            SqlPromo = SqlPromo & "MARCA, MODELO,"
+        End If
+        SqlPromo = SqlPromo & "MODELYEAR,BODYTYPE,PLAZAS,FUEL,CO2,TRACCION,CAMBIO,CV,CC,NPTAS,NUM_VELOCIDADES,ACABADOS,VERSION "
+        If UserInfo.accessCanales Then SqlPromo &= ",CANAL "
+        If is_Advertised() Then SqlPromo &= ",CASE WHEN PUBLI=1 then 'Yes' else 'No' end "
+        If bCdn = True Then SqlPromo &= ",cm.MARKET_NAME "
+        If VarProducto.Var_Pais.Contains("CR") Then
+            SqlPromo &= ") t1 "
+            SqlPromo &= WhereGModelo
+        Else
+            SqlPromo &= " "
+        End If
+
+        Dim SQlCdn As String = ""
+        If bCdn = True Or VarProducto.Var_Pais.Contains("CR") Then
+            If bCdn = True Then
+                If VarProducto.Var_Pais.Contains("CR") Then
+                    SQlCdn = "select a.marca as make, a.MODELO as model, IIF(b.cr is null, a.modelolocal, b.cr) modeloLocal INTO #AliasCR from (select MARCA, MODELO, MODELOLOCAL from promosim_zaltemex.dbo.CR_Vista_Producto_Seg_Id group by MARCA, MODELO, MODELOLOCAL) a left join (select MAKE, model, CR from promosim_zaltemex.dbo.conf_CODMODELS where CR is not null) b on b.MAKE = a.MARCA and b.MODEL = a.MODELO "
+                    SQlCdn &= "Select a.pais,a.id, a.segmento, "
+                    SQlCdn &= "CASE A.PAIS WHEN 'CR' THEN (CASE a.marca  WHEN 'JALBEREX'  THEN 'RSM'  ELSE a.marca  END) ELSE a.marca END AS marca, "
+                    SQlCdn &= "CASE A.PAIS WHEN 'CR' then cr.modeloLocal ELSE a.modelo END AS modelo, a.version, a.modelyear, a.bodytype, a.plazas, a.fuel, "
+                    SQlCdn &= "a.traccion, a.cambio, a.nptas, a.num_velocidades, a.acabados, a.precio, a.monitorizada_DE, a.monitorizada_ES, "
+                    SQlCdn &= "a.monitorizada_FR, a.monitorizada_GB, a.monitorizada_IT, a.monitorizada_PT, a.monitorizada_RU, a.monitorizada_NE, "
+                    SQlCdn &= "a.SEG1, a.SEG2, a.SEG3, a.SEG4, a.SEG5, a.monitorizada_CR, a.monitorizada_TR, a.co2, a.cc, a.cv, cm.MARKET_NAME "
+                    SQlCdn &= "INTO #p FROM (" & selProducto.Replace("INTO #p", "") & ") a LEFT JOIN promosim_zaltemex.dbo.conf_CODMODELS cm "
+                    SQlCdn &= "on cm.MAKE = a.marca And cm.MODEL = a.modelo "
+                    SQlCdn &= "left join #AliasCR cr on cr.MAKE = a.marca and cr.MODEL = a.modelo "
+                Else
+                    SQlCdn &= "Select a.*, cm.MARKET_NAME INTO #p FROM (" & selProducto.Replace("INTO #p", "") & ") a LEFT JOIN promosim_zaltemex.dbo.conf_CODMODELS cm "
+                    SQlCdn &= "on cm.MAKE = a.marca and cm.MODEL = a.modelo "
+                End If
+            Else
+                SQlCdn = "select a.marca as make, a.MODELO as model, IIF(b.cr is null, a.modelolocal, b.cr) modeloLocal INTO #AliasCR from (select MARCA, MODELO, MODELOLOCAL from promosim_zaltemex.dbo.CR_Vista_Producto_Seg_Id group by MARCA, MODELO, MODELOLOCAL) a left join (select MAKE, model, CR from promosim_zaltemex.dbo.conf_CODMODELS where CR is not null) b on b.MAKE = a.MARCA and b.MODEL = a.MODELO "
+                SQlCdn &= "Select a.pais,a.id, a.segmento, "
+                SQlCdn &= "CASE A.PAIS WHEN 'CR' THEN (CASE a.marca  WHEN 'JALBEREX'  THEN 'RSM'  ELSE a.marca  END) ELSE a.marca END AS marca, "
+                SQlCdn &= "CASE A.PAIS WHEN 'CR' then cr.modeloLocal ELSE a.modelo END AS modelo, a.version, a.modelyear, a.bodytype, a.plazas, a.fuel, "
+                SQlCdn &= "a.traccion, a.cambio, a.nptas, a.num_velocidades, a.acabados, a.precio, a.monitorizada_DE, a.monitorizada_ES, "
+                SQlCdn &= "a.monitorizada_FR, a.monitorizada_GB, a.monitorizada_IT, a.monitorizada_PT, a.monitorizada_RU, a.monitorizada_NE, "
+                SQlCdn &= "a.SEG1, a.SEG2, a.SEG3, a.SEG4, a.SEG5, a.monitorizada_CR, a.monitorizada_TR, a.co2, a.cc, a.cv "
+                SQlCdn &= "INTO #p FROM (" & selProducto.Replace("INTO #p", "") & ") a left join #AliasCR cr on cr.MAKE = a.marca and cr.MODEL = a.modelo "
+            End If
+        End If
+
+
+        Dim SqlDonde As String = ""
+
+        If bCdn = True Or VarProducto.Var_Pais.Contains("CR") Then
+            If VarProducto.Var_Targets <> "" Then
+                SqlDonde = SQlCdn & vbCrLf & sqlTargets & vbCrLf & SqlMysteryShopping & vbCrLf
+            Else
+                SqlDonde = SQlCdn & vbCrLf & SqlMysteryShopping & vbCrLf
+            End If
+        Else
+            If VarProducto.Var_Targets <> "" Then
+                SqlDonde = selProducto & vbCrLf & sqlTargets & vbCrLf & SqlMysteryShopping & vbCrLf
+            Else
+                SqlDonde = selProducto & vbCrLf & SqlMysteryShopping & vbCrLf
+            End If
+        End If
+
+        'Proceso final con construcción del Cubo
+        SqlDonde = SqlDonde & SqlPromo & vbCrLf & SqlCambioMoneda
+        sqlCubo = SqlDonde & vbCrLf & sqlCubo
+
+        sqlCubo = sqlCubo & " FROM #m M,#p P,#cm CM "
+        sqlCubo = sqlCubo & "WHERE M.id = P.id And M.pais = P.PAIS "
+        sqlCubo = sqlCubo & "And M.MARCA=P.marca "
+        sqlCubo = sqlCubo & "And M.MODELO=P.modelo "
+        If bCdn = True Then
+            sqlCubo = sqlCubo & "And M.MARKET_NAME=P.MARKET_NAME "
+        End If
+        sqlCubo = sqlCubo & "And M.VERSION = P.version "
+        sqlCubo = sqlCubo & "And M.MODELYEAR = P.modelyear "
+        sqlCubo = sqlCubo & "And M.BODYTYPE = P.bodytype "
+        sqlCubo = sqlCubo & "And M.PLAZAS = P.plazas "
+        sqlCubo = sqlCubo & "And M.FUEL = P.fueL "
+        sqlCubo = sqlCubo & "And M.TRACCION = P.traccion "
+        sqlCubo = sqlCubo & "And M.CAMBIO = P.cambio "
+        sqlCubo = sqlCubo & "And M.NPTAS = P.nptas "
+        sqlCubo = sqlCubo & "And M.NUM_VELOCIDADES = P.num_velocidades "
+        sqlCubo = sqlCubo & "And M.ACABADOS = P.acabados "
+
+        'Condicion para añadir en la join de #p y #m, se crea aquí, al final, pues el filtro por publicidad se 
+        '   hace en la parte de NO bCdn ya que da problemas al tener filtro la propia creación de la select de #m 
+        '   (por canales, filtraban el universo, los precios salia incorrecto y por tanto las medias y los %)
+        If VarProducto.Var_Publi <> "" Then
+            SqlPromo &= " And PUBLI In (" & VarProducto.Var_Publi & ") "
+        End If
+        If UserInfo.acessOnlyAboveTheLine Then SqlPromo &= " And PUBLI=1 "
+
+        sqlCubo = sqlCubo & "And CM.FECHA_CM=M.FECHA "
+        sqlCubo = sqlCubo & "And CM.PAIS_CM=M.PAIS "
+        '**************** FIN Join promos y productos ***********************************************************
+
+        sqlCubo = sqlCubo & "group by M.PAIS,"
+        sqlCubo = sqlCubo & GroupG
+        sqlCubo = sqlCubo & "year(M.fecha),month(M.fecha)"
+
+        If isBasketConsulta Then
+            sqlCubo = ConstruirTablaID_Baskets("Basket").ToString & sqlCubo
+        End If
+
+        Return bRes
+    End Function
+
+End Module

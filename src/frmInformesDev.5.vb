@@ -1,0 +1,291 @@
+Imports System.ComponentModel
+Imports DevExpress.Spreadsheet
+Imports DevExpress.Office.Utils
+Imports DevExpress.Utils
+Imports DevExpress.XtraPivotGrid
+Imports DevExpress.XtraPivotGrid.Data
+Imports DevExpress.Data
+Imports DevExpress.Utils.Win
+Imports DevExpress.Utils.Drawing
+Imports DevExpress.XtraPrinting
+Imports DevExpress.XtraPrintingLinks
+Imports DevExpress.Utils.Frames
+Imports DevExpress.XtraCharts
+Imports DevExpress.XtraPivotGrid.Customization
+Imports DevExpress.XtraTab
+
+Partial Public Class frmInformesDev
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Public Class InfoGrid
+        Public lstInfo As String
+    End Class
+
+#Region "grafico dev ex"
+
+    Private Sub ChkSelection_CheckedChanged(sender As Object, e As EventArgs) Handles ChkSelection.CheckedChanged
+        Try
+
+            DevTab = Me.XtraTab.SelectedTabPage
+
+
+            If DevTab.Text = "Help" Then Exit Sub
+
+            Dim Grid As PivotGridControl = CType(DevTab.Controls(0), PivotGridControl)
+
+            If Grid Is Nothing Then Exit Sub
+
+            ' Toggle the option to use selected cells only.
+            Grid.OptionsChartDataSource.SelectionOnly = ChkSelection.Checked
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "360 Analyzer Tool")
+        End Try
+    End Sub
+
+    Public Sub OpcionesGrafico(ByRef Grid As DevExpress.XtraPivotGrid.PivotGridControl)
+        Try
+
+            ChkPoints.Checked = ChartDev.SeriesTemplate.LabelsVisibility = DefaultBoolean.True
+
+            Grid.OptionsChartDataSource.FieldValuesProvideMode = PivotChartFieldValuesProvideMode.Value
+            Grid.OptionsChartDataSource.ProvideDataByColumns = ChkSeries.Checked
+            Grid.OptionsChartDataSource.SelectionOnly = ChkSelection.Checked
+
+            Grid.OptionsChartDataSource.ProvideColumnTotals = False
+            Grid.OptionsChartDataSource.ProvideRowTotals = False
+
+            Grid.OptionsChartDataSource.MaxAllowedSeriesCount = 50
+            Grid.OptionsChartDataSource.MaxAllowedPointCountInSeries = 240
+
+            ChartDev.CrosshairOptions.ShowArgumentLine = True
+
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "360 Analyzer Tool")
+        End Try
+    End Sub
+
+    Private Sub XtraTab_ControlAdded(sender As Object, e As ControlEventArgs) Handles XtraTab.ControlAdded
+        XtraTab.SelectedTabPage = e.Control
+    End Sub
+
+    Private Sub XtraTab_ControlRemoved(sender As Object, e As ControlEventArgs) Handles XtraTab.ControlRemoved
+        If XtraTab.TabPages.Count < 1 Then
+            HabilitarBotones(False)
+            GrpChart.Visible = False
+        End If
+    End Sub
+
+    Private Sub XtraTab_SelectedPageChanged(sender As Object, e As TabPageChangedEventArgs) Handles XtraTab.SelectedPageChanged
+        Dim Tab_Actual As XtraTabPage
+        Dim Ctr_PgridControl As PivotGridControl
+
+        DevTab = Me.XtraTab.SelectedTabPage
+
+        If DevTab IsNot Nothing Then
+            If DevTab.Text = "Help" Then Exit Sub
+            If DevTab IsNot Nothing Then
+                If DevTab.Controls.Count >= 1 Then
+                    Pgrid = e.Page.Controls(0)
+
+                    Try
+                        For Each Tab_Actual In XtraTab.TabPages
+                            Ctr_PgridControl = Tab_Actual.Controls(0)
+                            Ctr_PgridControl.DestroyCustomization()
+                        Next
+                        frmTopN_Totals.Close()
+                        frmLstCamposCubo.Close()
+                    Catch ex As Exception
+
+                    End Try
+
+                    If ChkGraphics.Checked = True Then
+                        ChartDev.Series.Clear()
+                        ChartDev.DataSource = Pgrid
+                        OpcionesGrafico(Pgrid)
+
+                        CmbChart_SelectedIndexChanged(Nothing, Nothing)
+                    End If
+                End If
+            End If
+        End If
+    End Sub
+
+    Private Sub BarButtonItem3_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarBtnListaCampos.ItemClick
+        Try
+
+            DevTab = Me.XtraTab.SelectedTabPage
+
+            If DevTab.Text = "Help" Then Exit Sub
+
+            Dim Grid As PivotGridControl = CType(DevTab.Controls(0), PivotGridControl)
+
+            If Grid Is Nothing Then Exit Sub
+
+            frmLstCamposCubo.ShowDialog()
+            frmLstCamposCubo.Dispose()
+        Catch ex As Exception
+
+        End Try
+    End Sub
+    Private Function isPorcFirstMedida() As Boolean
+        isPorcFirstMedida = False
+        Try
+            If Pgrid Is Nothing Then Exit Function
+            If Pgrid.GetFieldsByArea(DevExpress.XtraPivotGrid.PivotArea.DataArea)(0).ToString.Contains("%") Then
+                isPorcFirstMedida = True
+                Exit Function
+            Else
+                isPorcFirstMedida = False
+            End If
+        Catch ex As Exception
+
+        End Try
+    End Function
+
+    Private Sub lblChartPreview_Click(sender As Object, e As EventArgs) Handles lblChartPreview.Click
+        If ChartDev IsNot Nothing Then
+            Dim composite As CompositeLink = New CompositeLink(New PrintingSystem())
+            Dim link As PrintableComponentLink = New PrintableComponentLink()
+            ' reference the required control in the PrintableComponent property.
+            link.Component = ChartDev
+            composite.Links.Add(link)
+            composite.Landscape = True
+
+            composite.PrintingSystem.Document.AutoFitToPagesWidth = 1
+
+            ' Invoke the Ribbon Print Preview form
+            ' to show the report preview and printing options.
+            composite.ShowRibbonPreviewDialog(Me.LookAndFeel)
+        End If
+    End Sub
+
+
+    Private Sub CheckEdit1_CheckedChanged(sender As Object, e As EventArgs) Handles chkMostrarValoresPorc.CheckedChanged
+        Try
+
+            Dim diagram As XYDiagram = CType(ChartDev.Diagram, XYDiagram)
+            If chkMostrarValoresPorc.Checked = True Then
+                diagram.AxisY.Label.TextPattern = "{V:0.00%}"
+
+                ChartDev.SeriesTemplate.LegendTextPattern = "{V:0.00%}"
+                ChartDev.SeriesTemplate.Label.TextPattern = "{V:0.00%}"
+
+            Else
+                diagram.AxisY.Label.TextPattern = "{V:n}"
+                ChartDev.SeriesTemplate.LegendTextPattern = "{V:n}"
+                ChartDev.SeriesTemplate.Label.TextPattern = "{V:n}"
+            End If
+
+            AñadirLineadeCero(chkMostrarValoresPorc.Checked)
+            diagram = Nothing
+
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Private Sub SpinEdit1_EditValueChanged(sender As Object, e As EventArgs) Handles spinMedMov.EditValueChanged
+        Try
+            AñadirMedidaMovil(chkMedMovil.Checked)
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+
+    Private ReadOnly Property MovingAverageIndicators As List(Of MovingAverage)
+        Get
+            If ChartDev.Series.Count = 0 Then
+                Return Nothing
+            End If
+
+            Dim xyView As XYDiagram2DSeriesViewBase = TryCast(ChartDev.Series(0).View, XYDiagram2DSeriesViewBase)
+            If xyView Is Nothing Then
+                Return Nothing
+            End If
+
+            Dim lista As List(Of MovingAverage) = New List(Of MovingAverage)()
+            For Each ind As Indicator In xyView.Indicators
+                Dim TmpMovingAverage = TryCast(ind, MovingAverage)
+                If TmpMovingAverage IsNot Nothing Then
+                    lista.Add(TmpMovingAverage)
+                End If
+            Next
+
+            If lista IsNot Nothing Then
+                Return lista
+            Else
+                Return Nothing
+            End If
+        End Get
+    End Property
+
+    Private Sub chkMedMovil_CheckedChanged(sender As Object, e As EventArgs) Handles chkMedMovil.CheckedChanged
+
+        AñadirMedidaMovil(chkMedMovil.Checked)
+    End Sub
+
+#End Region
+
+    Private Sub BarButtonItem3_ItemClick_1(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs)
+
+    End Sub
+
+    Private Shared Function TextoSql(ByVal valor As String) As String
+        Return Replace(valor, "'", "''")
+    End Function
+
+    Private Sub chkNombreColumnas_CheckedChanged(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs)
+        UserInfo.ExportNombreColumnas = chkNombreColumnas.Checked
+
+        Dim Sql As String = "Select * from usrOpciones where iduser='" & TextoSql(UserInfo.IdUser) & "' and passuser='" & TextoSql(UserInfo.PassUser) & "' and tipo='EXPORTNOMBRECOLUMNAS' "
+        Dim Ds As New DataSet
+        Ds = WebDs.MyReader(Sql, True, "YOUR_SERVICE_KEY", "Table")
+        Dim TmpValor As String = "YES"
+        If Not UserInfo.ExportNombreColumnas Then TmpValor = "NO"
+        If Ds.Tables("Table").Rows.Count = 0 Then
+            Sql = "insert into usrOpciones values ('" & TextoSql(UserInfo.IdUser) & "','" & TextoSql(UserInfo.PassUser) & "','EXPORTNOMBRECOLUMNAS','" & TmpValor & "')"
+        Else
+            Sql = "update usrOpciones set VALOR='" & TmpValor & "' WHERE iduser='" & TextoSql(UserInfo.IdUser) & "' and passuser='" & TextoSql(UserInfo.PassUser) & "' and tipo='EXPORTNOMBRECOLUMNAS' "
+        End If
+        WebDs.MyReader(Sql, False, "YOUR_SERVICE_KEY", "Table")
+    End Sub
+
+    Private Sub chkExportInformacionCubo_CheckedChanged(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs)
+        UserInfo.ExportInformacionCubo = chkExportInformacionCubo.Checked
+
+        Dim Sql As String = "Select * from usrOpciones where iduser='" & TextoSql(UserInfo.IdUser) & "' and passuser='" & TextoSql(UserInfo.PassUser) & "' and tipo='EXPORTINFORMACIONCUBO' "
+        Dim Ds As New DataSet
+        Ds = WebDs.MyReader(Sql, True, "YOUR_SERVICE_KEY", "Table")
+        Dim TmpValor As String = "YES"
+        If Not UserInfo.ExportInformacionCubo Then TmpValor = "NO"
+        If Ds.Tables("Table").Rows.Count = 0 Then
+            Sql = "insert into usrOpciones values ('" & TextoSql(UserInfo.IdUser) & "','" & TextoSql(UserInfo.PassUser) & "','EXPORTINFORMACIONCUBO','" & TmpValor & "')"
+        Else
+            Sql = "update usrOpciones set VALOR='" & TmpValor & "' WHERE iduser='" & TextoSql(UserInfo.IdUser) & "' and passuser='" & TextoSql(UserInfo.PassUser) & "' and tipo='EXPORTINFORMACIONCUBO' "
+        End If
+        WebDs.MyReader(Sql, False, "YOUR_SERVICE_KEY", "Table")
+    End Sub
+
+    Private Sub frmInformesDev_SizeChanged(sender As Object, e As EventArgs)
+        ' Con este código mantenemos el tamaño del Split a un proporcional.
+        If porcSplit <> 0 Then
+            Me.SplitContainerControl1.SplitterPosition = CInt(Me.Height * porcSplit)
+        End If
+    End Sub
+
+    Private Sub SplitContainerControl1_MouseUp(sender As Object, e As EventArgs) Handles SplitContainerControl1.MouseUp
+        DevTab = Me.XtraTab.SelectedTabPage
+        If DevTab IsNot Nothing Then
+            If DevTab.Text = "Help" Then Exit Sub
+            If porcSplit <> 0 Then
+                porcSplit = SplitContainerControl1.SplitterPosition / Me.Height
+            End If
+        End If
+    End Sub
+
+    Private Sub chkLeyend_CheckedChanged(sender As Object, e As EventArgs)
+        ChartDev.Legend.Visibility = Not chkLeyend.Checked
+    End Sub
+
+End Class

@@ -1,0 +1,28 @@
+Imports DevExpress.XtraEditors
+Imports DevExpress.XtraBars
+Imports AnalyzingPromotions.Declaraciones
+Public Class frmPublicidad
+
+    Public pais As String
+    Public id_Promocion As String
+
+    Private Sub frmPublicidad_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+
+        Dim web As String = WebDs.Url
+        Dim lwebparams As String() = web.Split("/"c)
+        Dim lparameEntity As String = lwebparams(2)
+        ' Callers must set pais and id_Promocion before the form loads.
+        Dim slpanificacion As String = "http://" & lparameEntity & "/CMT/AnalyzingProm.aspx?Pais=" & pais & "&IdPro=" & id_Promocion
+
+        webBrw.Navigate(slpanificacion)
+
+    End Sub
+
+    Private Sub BarBtnVolver_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarBtnVolver.ItemClick
+        webBrw.GoBack()
+    End Sub
+    Private Sub BarBtnVistaPrevia_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarBtnVistaPrevia.ItemClick
+        webBrw.ShowPrintPreviewDialog()
+    End Sub
+
+End Class

@@ -1,0 +1,45 @@
+Partial Class frmSeleccion
+    Inherits DevExpress.XtraEditors.XtraForm
+	Friend WithEvents Dev_LstMarca As DevExpress.XtraEditors.ListBoxControl
+    Friend WithEvents grpAcabados As DevExpress.XtraEditors.GroupControl
+	Friend WithEvents Dev_LstAcabados As DevExpress.XtraEditors.ListBoxControl
+    Friend WithEvents grpVelocidades As DevExpress.XtraEditors.GroupControl
+	Friend WithEvents Dev_LstVelocidades As DevExpress.XtraEditors.ListBoxControl
+    Friend WithEvents grpPuertas As DevExpress.XtraEditors.GroupControl
+	Friend WithEvents Dev_LstPuertas As DevExpress.XtraEditors.ListBoxControl
+    Friend WithEvents grpCC As DevExpress.XtraEditors.GroupControl
+	Friend WithEvents Dev_LstCC As DevExpress.XtraEditors.ListBoxControl
+    Friend WithEvents grpCambio As DevExpress.XtraEditors.GroupControl
+	Friend WithEvents Dev_LstCambio As DevExpress.XtraEditors.ListBoxControl
+    Friend WithEvents NuiPanel1 As Nevron.UI.WinForm.Controls.NUIPanel
+	Friend WithEvents IC As InicioCubo
+    Friend WithEvents Dev_Tab As DevExpress.XtraTab.XtraTabControl
+    Friend WithEvents Dev_TabProducto As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents grpVersiones As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents Dev_LstVersion As DevExpress.XtraEditors.ListBoxControl
+    Friend WithEvents BarBtnLimpiar As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarChkMostrarTodas As DevExpress.XtraBars.BarEditItem
+    Friend WithEvents chkMostrarTodas As DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit
+    Friend WithEvents RepositoryItemMarqueeProgressBar1 As DevExpress.XtraEditors.Repository.RepositoryItemMarqueeProgressBar
+    Friend WithEvents grpSegmento As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents Dev_LstSegmento As DevExpress.XtraEditors.ListBoxControl
+    Friend WithEvents btnMarcasFavoritas As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents Bar1 As DevExpress.XtraBars.Bar
+    Friend WithEvents BarVersion As DevExpress.XtraBars.BarStaticItem
+    Friend WithEvents BarUser As DevExpress.XtraBars.BarStaticItem
+    Friend WithEvents BarDataUntil As DevExpress.XtraBars.BarStaticItem
+    Friend WithEvents BarSeg As DevExpress.XtraBars.BarStaticItem
+    Friend WithEvents BarMenuConsultas As DevExpress.XtraBars.BarSubItem
+    Friend WithEvents PopMenu As DevExpress.XtraBars.PopupMenu
+    Friend WithEvents btnGenerarNew As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BgW2 As System.ComponentModel.BackgroundWorker
+    Friend WithEvents chkPounds As DevExpress.XtraBars.BarCheckItem
+    Friend WithEvents btnAllPromos As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents btnInfMSDSC As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents DefaultLookAndFeel1 As DevExpress.LookAndFeel.DefaultLookAndFeel
+    Friend WithEvents btnBaskets As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents chkBaskets As DevExpress.XtraBars.BarCheckItem
+    Friend WithEvents BarButtonItem1 As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents btnExcel_PricePos As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents chkExcel_PricePos As DevExpress.XtraBars.BarCheckItem
+End Class

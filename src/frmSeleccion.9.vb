@@ -1,0 +1,323 @@
+Imports DevExpress.XtraBars
+
+Partial Public Class frmSeleccion
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Private Sub cargarBasketsPais()
+        Dim popupMenu As New PopupMenu()
+        With popupMenu
+            .Manager = BarManager1
+            .MenuAppearance.MenuCaption.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+            .ShowCaption = True
+        End With
+        popupMenu.ItemLinks.Clear()
+        Dim menuPais As New BarSubItem()
+        Dim vPais As String = ""
+        Dim menuMarca As New BarSubItem()
+        Dim vMarca As String = ""
+        Dim menuModelo As New BarSubItem()
+        Dim vModelo As String = ""
+
+        If UserInfo.accessBasketsAdmin Then
+            Dim boton As New BarButtonItem
+            With boton
+                .Tag = "Administración"
+                .Caption = "Baskets administration"
+                .Name = "Administración"
+                .Glyph = My.Resources.refresh_2
+            End With
+            popupMenu.AddItem(boton)
+
+            Dim boton_reset_price As New BarButtonItem
+            With boton_reset_price
+                .Tag = "List Price"
+                .Caption = "List Price"
+                .Name = "List Price"
+                .Glyph = My.Resources.price_info_512
+            End With
+            popupMenu.AddItem(boton_reset_price)
+        End If
+
+        Dim query As String = "SELECT distinct b.COD_PAIS,b.ID_BASKET,b.MARCA,b.MODELO,b.BASKET FROM BASKETS_DEF b,usrEmpresasBasketsUsuarios e,usrMercados m,BASKETS_MOD mod where b.MARCA=e.MARCA_BASKET and m.Mercados= b.COD_PAIS and m.IdUser =e.IdUser AND b.COD_PAIS=mod.COD_PAIS and b.ID_BASKET=mod.ID_BASKET"
+        Dim idUserSql As String = Replace(CStr(UserInfo.IdUser), "'", "''")
+        Dim empresaSql As String = Replace(CStr(UserInfo.Empresa), "'", "''")
+        query += $" and  m.IdUser='{idUserSql}' and e.Empresa='{empresaSql}' order by 1,3,4,5"
+        Dim DS As New DataSet
+        DS = WebDs.MyReader(query.ToString, True, "<password>", "Table")
+        If DS.Tables("Table").Rows.Count > 0 And UserInfo.accessBasketsAdmin Then
+            Dim boton_static As New BarStaticItem()
+            With boton_static
+                .Tag = ""
+                .Caption = "-----------------------------"
+                .Name = ""
+                .TextAlignment = StringAlignment.Center
+            End With
+            popupMenu.AddItem(boton_static)
+        End If
+
+        Dim beginGroup As Boolean = False
+        For i As Integer = 0 To DS.Tables("Table").Rows.Count - 1
+            If vPais <> DS.Tables("Table").Rows(i).Item("COD_PAIS") Then
+                vMarca = ""
+                vModelo = ""
+                If vMarca <> DS.Tables("Table").Rows(i).Item("MARCA") Then
+                    vModelo = ""
+                    menuPais = CargarSubMenuBasket(popupMenu, DS.Tables("Table").Rows(i).Item("COD_PAIS"), DS.Tables("Table").Rows(i).Item("COD_PAIS"), "COD_PAIS", beginGroup)
+                    vPais = DS.Tables("Table").Rows(i).Item("COD_PAIS")
+
+                    Dim boton_todas_marcas As New BarButtonItem
+                    With boton_todas_marcas
+                        .Tag = DS.Tables("Table").Rows(i).Item("COD_PAIS")
+                        .Caption = "All brands"
+                        .Name = "ALL_BRANDS"
+                        .Glyph = My.Resources.all
+                    End With
+                    menuPais.AddItem(boton_todas_marcas)
+
+                    menuMarca = CargarSubMenuBasket(menuPais, DS.Tables("Table").Rows(i).Item("MARCA"), DS.Tables("Table").Rows(i).Item("MARCA"), "MARCA", beginGroup)
+                    vMarca = DS.Tables("Table").Rows(i).Item("MARCA")
+
+                    Dim boton_todas_carlines As New BarButtonItem
+                    With boton_todas_carlines
+                        .Tag = $"{DS.Tables("Table").Rows(i).Item("COD_PAIS")}***{DS.Tables("Table").Rows(i).Item("MARCA")}"
+                        .Caption = "All car lines"
+                        .Name = "ALL_CAR_LINES"
+                        .Glyph = My.Resources.all
+                    End With
+                    menuMarca.AddItem(boton_todas_carlines)
+
+                    menuModelo = CargarSubMenuBasket(menuMarca, DS.Tables("Table").Rows(i).Item("MARCA"), DS.Tables("Table").Rows(i).Item("MODELO"), "MODELO", beginGroup)
+                    vModelo = DS.Tables("Table").Rows(i).Item("MODELO")
+
+                    Dim boton_todos_baskets As New BarButtonItem
+                    With boton_todos_baskets
+                        .Tag = $"{DS.Tables("Table").Rows(i).Item("COD_PAIS")}***{DS.Tables("Table").Rows(i).Item("MARCA")}***{DS.Tables("Table").Rows(i).Item("MODELO")}"
+                        .Caption = "All baskets"
+                        .Name = "ALL_BASKETS"
+                        .Glyph = My.Resources.all
+                    End With
+                    menuModelo.AddItem(boton_todos_baskets)
+                Else
+                    If vModelo <> DS.Tables("Table").Rows(i).Item("MODELO") Then
+                        menuModelo = CargarSubMenuBasket(menuMarca, DS.Tables("Table").Rows(i).Item("MARCA"), DS.Tables("Table").Rows(i).Item("MODELO"), "MODELO", beginGroup)
+                        vModelo = DS.Tables("Table").Rows(i).Item("MODELO")
+                    End If
+                End If
+            Else
+                If vMarca <> DS.Tables("Table").Rows(i).Item("MARCA") Then
+                    menuMarca = CargarSubMenuBasket(menuPais, DS.Tables("Table").Rows(i).Item("MARCA"), DS.Tables("Table").Rows(i).Item("MARCA"), "MARCA", beginGroup)
+                    vMarca = DS.Tables("Table").Rows(i).Item("MARCA")
+
+                    Dim boton_todas_carlines As New BarButtonItem
+                    With boton_todas_carlines
+                        .Tag = $"{DS.Tables("Table").Rows(i).Item("COD_PAIS")}***{DS.Tables("Table").Rows(i).Item("MARCA")}"
+                        .Caption = "All car lines"
+                        .Name = "ALL_CAR_LINES"
+                        .Glyph = My.Resources.all
+                    End With
+                    menuMarca.AddItem(boton_todas_carlines)
+
+                    menuModelo = CargarSubMenuBasket(menuMarca, DS.Tables("Table").Rows(i).Item("MARCA"), DS.Tables("Table").Rows(i).Item("MODELO"), "MODELO", beginGroup)
+                    vModelo = DS.Tables("Table").Rows(i).Item("MODELO")
+
+                    Dim boton_todos_baskets As New BarButtonItem
+                    With boton_todos_baskets
+                        .Tag = $"{DS.Tables("Table").Rows(i).Item("COD_PAIS")}***{DS.Tables("Table").Rows(i).Item("MARCA")}***{DS.Tables("Table").Rows(i).Item("MODELO")}"
+                        .Caption = "All baskets"
+                        .Name = "ALL_BASKETS"
+                        .Glyph = My.Resources.all
+                    End With
+                    menuModelo.AddItem(boton_todos_baskets)
+                Else
+                    If vModelo <> DS.Tables("Table").Rows(i).Item("MODELO") Then
+                        menuModelo = CargarSubMenuBasket(menuMarca, DS.Tables("Table").Rows(i).Item("MARCA"), DS.Tables("Table").Rows(i).Item("MODELO"), "MODELO", beginGroup)
+                        vModelo = DS.Tables("Table").Rows(i).Item("MODELO")
+
+                        Dim boton_todos_baskets As New BarButtonItem
+                        With boton_todos_baskets
+                            .Tag = $"{DS.Tables("Table").Rows(i).Item("COD_PAIS")}***{DS.Tables("Table").Rows(i).Item("MARCA")}***{DS.Tables("Table").Rows(i).Item("MODELO")}"
+                            .Caption = "All baskets"
+                            .Name = "ALL_BASKETS"
+                            .Glyph = My.Resources.all
+                        End With
+                        menuModelo.AddItem(boton_todos_baskets)
+                    End If
+                End If
+            End If
+            Dim boton_basket As New BarButtonItem
+            With boton_basket
+                .Tag = $"{DS.Tables("Table").Rows(i).Item("COD_PAIS")}***{DS.Tables("Table").Rows(i).Item("MARCA")}***{DS.Tables("Table").Rows(i).Item("MODELO")}***{DS.Tables("Table").Rows(i).Item("ID_BASKET")}"
+                .Caption = DS.Tables("Table").Rows(i).Item("BASKET")
+                .Name = "BASKET"
+            End With
+            menuModelo.AddItem(boton_basket)
+        Next
+        popupMenu.ShowPopup(Cursor.Position)
+    End Sub
+
+    Private Function CargarSubMenuBasket(ByRef PopUp As PopupMenu, MyTag As String, MyCaption As String, MyName As String, Optional beginGroup As Boolean = False) As BarSubItem
+        Dim menuPais As New BarSubItem() With {.Tag = MyTag, .Caption = MyCaption, .Name = MyName}
+        PopUp.AddItem(menuPais)
+        Return menuPais
+    End Function
+
+    Private Function CargarSubMenuBasket(ByRef PopUp As BarSubItem, MyTag As String, MyCaption As String, MyName As String, Optional beginGroup As Boolean = False) As BarSubItem
+        If beginGroup Then
+            Dim boton_static As New BarStaticItem()
+            With boton_static
+                .Tag = ""
+                .Caption = "-----------------------------"
+                .Name = ""
+                .TextAlignment = StringAlignment.Center
+            End With
+            PopUp.AddItem(boton_static)
+        End If
+
+        Dim menuPais As New BarSubItem() With {.Tag = MyTag, .Caption = MyCaption, .Name = MyName}
+        PopUp.AddItem(menuPais)
+        Return menuPais
+    End Function
+
+    Private Sub chkBaskets_CheckedChanged(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles chkBaskets.CheckedChanged
+        btnBaskets.Enabled = chkBaskets.Checked
+        btnExcel_PricePos.Enabled = Not chkBaskets.Checked
+        btnExcel_PromoActiv.Enabled = Not chkBaskets.Checked
+        If chkBaskets.Checked Then
+            chkExcel_PricePos.Checked = Not chkBaskets.Checked
+            btnExcel_PricePos.Enabled = Not chkBaskets.Checked
+            chkExcel_PromoActiv.Checked = Not chkBaskets.Checked
+            btnExcel_PromoActiv.Enabled = Not chkBaskets.Checked
+
+            chkPPTX_AveragePromoBenef.Checked = Not chkBaskets.Checked
+            btnPPTX_AveragePromoBenef.Enabled = Not chkBaskets.Checked
+
+        End If
+
+        If Not chkBaskets.Checked Then
+            btnExcel_PricePos.Enabled = chkExcel_PricePos.Checked
+            btnExcel_PromoActiv.Enabled = chkExcel_PromoActiv.Checked
+            btnPPTX_AveragePromoBenef.Enabled = chkPPTX_AveragePromoBenef.Checked
+        End If
+
+        btnGenerarNew.Enabled = Not btnBaskets.Enabled
+        BtnGenerar.Enabled = Not btnBaskets.Enabled
+        BarMenuConsultas.Enabled = Not btnBaskets.Enabled
+
+        For Each c In Dev_Tab.TabPages(0).Controls
+            If c.name <> "GrpPromociones" And c.name <> "Dev_LstPromociones" Then
+                c.enabled = Not btnBaskets.Enabled
+            End If
+        Next
+
+        If chkBaskets.Checked Then
+            btnBaskets.Appearance.ForeColor = Color.DarkRed
+        Else
+            btnBaskets.Appearance.ForeColor = Color.Black
+            datosBaskets(0) = ""
+            datosBaskets(1) = ""
+            datosBaskets(2) = ""
+            datosBaskets(3) = ""
+        End If
+
+        BarBtnLimpiar.Enabled = Not chkBaskets.Checked
+
+        isBasketConsulta = chkBaskets.Checked
+        isBasketExcel = chkExcel_PricePos.Checked
+
+
+    End Sub
+
+    Private Sub BarButtonItem1_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarButtonItem1.ItemClick
+        frmTramosComp.ShowDialog()
+        frmTramosComp.Dispose()
+    End Sub
+
+    Private Sub chkExcel_PricePos_CheckedChanged(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles chkExcel_PricePos.CheckedChanged
+        btnExcel_PricePos.Enabled = chkExcel_PricePos.Checked
+        btnBaskets.Enabled = Not chkExcel_PricePos.Checked
+        If chkExcel_PricePos.Checked Then
+            chkBaskets.Checked = Not chkExcel_PricePos.Checked
+            btnBaskets.Enabled = Not chkExcel_PricePos.Checked
+            chkExcel_PromoActiv.Checked = Not chkExcel_PricePos.Checked
+            btnExcel_PromoActiv.Enabled = Not chkExcel_PricePos.Checked
+
+            chkPPTX_AveragePromoBenef.Checked = Not chkExcel_PricePos.Checked
+            btnPPTX_AveragePromoBenef.Enabled = Not chkExcel_PricePos.Checked
+
+        End If
+        If Not chkExcel_PricePos.Checked Then
+            btnBaskets.Enabled = chkBaskets.Checked
+            btnExcel_PromoActiv.Enabled = chkExcel_PromoActiv.Checked
+            btnPPTX_AveragePromoBenef.Enabled = chkPPTX_AveragePromoBenef.Checked
+        End If
+
+        btnGenerarNew.Enabled = Not btnExcel_PricePos.Enabled
+        BtnGenerar.Enabled = Not btnExcel_PricePos.Enabled
+        BarMenuConsultas.Enabled = Not btnExcel_PricePos.Enabled
+
+        For Each c In Dev_Tab.TabPages(0).Controls
+            c.enabled = Not btnExcel_PricePos.Enabled
+        Next
+        IC.Enabled = Not btnExcel_PricePos.Enabled
+
+        chkPounds.Enabled = Not btnExcel_PricePos.Enabled
+        BarBtnLimpiar.Enabled = Not btnExcel_PricePos.Enabled
+
+        isBasketConsulta = chkBaskets.Checked
+        isBasketExcel = chkExcel_PricePos.Checked
+
+    End Sub
+
+    Private Sub btnExcel_PricePos_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles btnExcel_PricePos.ItemClick
+        cargarBasketsPais()
+    End Sub
+
+    Private Sub btnExcel_PromoActiv_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles btnExcel_PromoActiv.ItemClick
+        cargarBasketsPais()
+    End Sub
+
+    Private Sub chkExcel_PromoActiv_CheckedChanged(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles chkExcel_PromoActiv.CheckedChanged
+        btnExcel_PromoActiv.Enabled = chkExcel_PromoActiv.Checked
+        btnBaskets.Enabled = Not chkExcel_PromoActiv.Checked
+        If chkExcel_PromoActiv.Checked Then
+            chkBaskets.Checked = Not chkExcel_PromoActiv.Checked
+            btnBaskets.Enabled = Not chkExcel_PromoActiv.Checked
+            chkExcel_PricePos.Checked = Not chkExcel_PromoActiv.Checked
+            btnExcel_PricePos.Enabled = Not chkExcel_PromoActiv.Checked
+
+            chkPPTX_AveragePromoBenef.Checked = Not chkExcel_PromoActiv.Checked
+            btnPPTX_AveragePromoBenef.Enabled = Not chkExcel_PromoActiv.Checked
+
+        End If
+        If Not chkExcel_PromoActiv.Checked Then
+            btnBaskets.Enabled = chkBaskets.Checked
+            btnExcel_PricePos.Enabled = chkExcel_PricePos.Checked
+            btnPPTX_AveragePromoBenef.Enabled = chkPPTX_AveragePromoBenef.Checked
+        End If
+        btnGenerarNew.Enabled = Not btnExcel_PromoActiv.Enabled
+        BtnGenerar.Enabled = Not btnExcel_PromoActiv.Enabled
+        BarMenuConsultas.Enabled = Not btnExcel_PromoActiv.Enabled
+
+        For Each c In Dev_Tab.TabPages(0).Controls
+            c.enabled = Not btnExcel_PromoActiv.Enabled
+        Next
+        IC.Enabled = Not btnExcel_PromoActiv.Enabled
+
+        chkPounds.Enabled = Not btnExcel_PromoActiv.Enabled
+        BarBtnLimpiar.Enabled = Not btnExcel_PromoActiv.Enabled
+
+
+        isBasketConsulta = chkBaskets.Checked
+        isBasketExcel = chkExcel_PromoActiv.Checked
+
+    End Sub
+
+    Private Sub grpTargets_MouseDoubleClick(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles grpTargets.MouseDoubleClick
+        DesmarcarLista(Dev_LstTargets)
+    End Sub
+
+    Private Sub btnPPTX_AveragePromoBenef_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles btnPPTX_AveragePromoBenef.ItemClick
+        cargarBasketsPais()
+    End Sub
+
+End Class
