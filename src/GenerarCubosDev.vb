@@ -2,6 +2,32 @@ Imports DevExpress.XtraSplashScreen
 Partial Public Module GenerarCubosDev
     Dim sqlCubo As String
 
+    ' Pieces of the cube SQL that PopulateRecordsetNew2017 puts together: the dimension columns
+    ' (SelectG, each ending in ","), their GROUP BY (GroupG, the same), the product filters on the
+    ' promotions (WhereG; WhereGSinModelo without the model, WhereGModelo only the model, for CR
+    ' whose models are renamed after the filter) and the #p product table (selProducto).
+    Dim SelectG As String = ""
+    Dim GroupG As String = ""
+    Dim WhereG As String = ""
+    Dim WhereGSinModelo As String = ""
+    Dim WhereGModelo As String = ""
+    Dim selProducto As String = ""
+
+    ''' <summary>The pivot grid of the report being generated (BgW2 fills it, frmSeleccion adds it to a tab).</summary>
+    Public Pgrid As DevExpress.XtraPivotGrid.PivotGridControl
+
+    ' The sixteen promotion types whose sum is the benefit (MARFIX, MARVAR, MSDSC and MSBEST are
+    ' apart), and the seven groups the types are shown in.
+    Private ReadOnly TiposBeneficio() As String = {"AFSAL", "BONUS", "DEMO", "DSC", "EXTRA", "FINAN", "GOVMT", "INS", "LEAS", "OFFER", "PRICE", "RGALL", "SCRAP", "STOCK", "TEST", "TRADN"}
+    Private ReadOnly GruposPromo()() As String = {
+        New String() {"CASH", "DSC", "STOCK"},
+        New String() {"TRADE_IN", "TRADN", "SCRAP", "GOVMT"},
+        New String() {"G_FINAN", "FINAN", "LEAS"},
+        New String() {"PRODUCT", "EXTRA", "OFFER", "PRICE"},
+        New String() {"SERVICE", "AFSAL", "INS"},
+        New String() {"DEALER", "RGALL", "BONUS"},
+        New String() {"OTHER", "DEMO", "TEST"}}
+
     Public Function PopulateRecordsetNew2017() As Boolean
         Dim bRes As Boolean = True
 
@@ -65,7 +91,7 @@ Partial Public Module GenerarCubosDev
         sqlCubo = sqlCubo & "SUM(MAT) AS mat,"
         sqlCubo = sqlCubo & "ROUND(SUM(M.PRECIO*strCAMBIOMONEDAstrMAT*1.0) ,2) AS precio,"
 
-        If is_Benefit() Or is_Effort() Or is_Dealer() Or is_anyPROMO(False) Or is_anyPROMO_BRAND(False) Or is_anyPROMO_DEALER(False) Or is_anyPROMO_TAXES(False) Or is_anyGroupPROMO(False) Or is_APB_TAX_excl() Or is_Other_Contrib() Or is_Promotions_Tax_excl() Then
+        If is_Benefit() Or is_Effort() Or is_Brand() Or is_Dealer() Or is_Taxes() Or is_anyPROMO(False) Or is_anyPROMO_BRAND(False) Or is_anyPROMO_DEALER(False) Or is_anyPROMO_TAXES(False) Or is_anyGroupPROMO(False) Or is_APB_TAX_excl() Or is_Other_Contrib() Or is_Promotions_Tax_excl() Then
             ' Preparo las fórmulas de Benefit/Effort para que usen el campo precio("TOT.PRECIO"), el cubo siempre va agrupado
             sqlCubo += ConstruirSELECT_Benefit_Effort_PPAL_byTipo() ' Construccion de Select principal de Benefit /Effort
         End If
@@ -424,5 +450,258 @@ Partial Public Module GenerarCubosDev
 
         Return bRes
     End Function
+
+    ''' <summary>The batch that the last PopulateRecordsetNew2017 built; its last statement is the SELECT of the cube.</summary>
+    Public Function GetSqlCubo() As String
+        Return sqlCubo
+    End Function
+
+    ''' <summary>
+    ''' The expression of a cube dimension in the SELECT and GROUP BY of the cube (M. the promotions of
+    ''' #m, P. the products of #p). Country and Year + Month are always selected (pais, strAnio, strMes)
+    ''' and the ranges come from FillSqlTramos, so they give "". Advertised and Channel are in #m only
+    ''' when the dimension is chosen and the user sees the channels.
+    ''' </summary>
+    Private Function ExpresionDimension(ByVal dimension As String) As String
+        Select Case dimension
+            Case "Segment" : Return "P.SEGMENTO"
+            Case "Brand" : Return "M.MARCA"
+            Case "Model" : Return "M.MODELO"
+            Case "Mod. Market Name" : Return "M.MARKET_NAME"
+            Case "Model year" : Return "M.MODELYEAR"
+            Case "Body Type" : Return "M.BODYTYPE"
+            Case "Seats" : Return "M.PLAZAS"
+            Case "Fuel" : Return "M.FUEL"
+            Case "Co2" : Return "M.CO2"
+            Case "Wheel drive" : Return "M.TRACCION"
+            Case "Transmission" : Return "M.CAMBIO"
+            Case "CV" : Return "M.CV"
+            Case "CC" : Return "M.CC"
+            Case "Doors" : Return "M.NPTAS"
+            Case "Speeds" : Return "M.NUM_VELOCIDADES"
+            Case "Trim" : Return "M.ACABADOS"
+            Case "Version" : Return "M.VERSION"
+            Case "Advertised" : Return "M.PUBLI"
+            Case "Channel" : If UserInfo.accessCanales Then Return "M.CANAL"
+        End Select
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' The columns of the cube's result that show a dimension, with their captions: a column named
+    ''' as the dimension, pais for Country, strAnio and strMes (Year, Month) for Year + Month and
+    ''' the trXXAg columns of FillSqlTramos for the ranges. None for an unknown dimension.
+    ''' </summary>
+    Public Function CamposDeDimension(ByVal dimension As String, Optional ByRef captions() As String = Nothing) As String()
+        captions = New String() {dimension}
+        Select Case dimension
+            Case "Country" : Return New String() {"pais"}
+            Case "Year + Month"
+                captions = New String() {"Year", "Month"}
+                Return New String() {"strAnio", "strMes"}
+            Case "CC ranges" : Return New String() {"trCCAg"}
+            Case "CV ranges" : Return New String() {"trCVAg"}
+            Case "Co2 ranges" : Return New String() {"trCo2Ag"}
+            Case "Price ranges" : Return New String() {"trPrecioAg"}
+        End Select
+        If ExpresionDimension(dimension) = "" Then
+            captions = New String() {}
+            Return New String() {}
+        End If
+        Return New String() {dimension}
+    End Function
+
+    ''' <summary>
+    ''' Fills SelectG ("expr AS [Dimension],") and GroupG ("expr,") from the quoted dimension names of
+    ''' the layout ('Brand', 'Model', ...).
+    ''' </summary>
+    Private Sub ContruirSqlFromDimensiones(ByVal camposDimension As Object)
+        For Each obj In camposDimension
+            Dim dimension As String = obj.ToString.Replace("'", "")
+            Dim expr As String = ExpresionDimension(dimension)
+            If expr <> "" AndAlso Not GroupG.Contains(expr & ",") Then
+                SelectG = SelectG & expr & " AS [" & dimension & "],"
+                GroupG = GroupG & expr & ","
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The product filters of the selection (VarProducto, and the brands the user may see) as
+    ''' " AND COLUMN IN (...)" conditions on the promotions: WhereG all of them, WhereGSinModelo all but
+    ''' the model, WhereGModelo " WHERE MODELO IN (...)" (or "") for the CR table t1.
+    ''' </summary>
+    Private Sub ConstruirWhereFromFiltros()
+        With VarProducto
+            WhereGSinModelo = FiltroIn("MARCA", .Var_Marca) & FiltroIn("BODYTYPE", .Var_BodyType) & FiltroIn("FUEL", .Var_Fuel) &
+                FiltroIn("NPTAS", .Var_Puertas) & FiltroIn("TRACCION", .Var_Traccion) & FiltroIn("MODELYEAR", .Var_ModelYear) &
+                FiltroIn("CO2", .Var_Co2) & FiltroIn("CC", .Var_CC) & FiltroIn("CV", .Var_CV) & FiltroIn("CAMBIO", .Var_Cambio) &
+                FiltroIn("PLAZAS", .Var_Plazas) & FiltroIn("NUM_VELOCIDADES", .Var_Velocidades) & FiltroIn("ACABADOS", .Var_Acabados) &
+                FiltroIn("VERSION", .Var_Versiones)
+            WhereGSinModelo = WhereGSinModelo & FiltroIn("MARCA", UserInfo.marcasAccess)
+            WhereG = WhereGSinModelo & FiltroIn("MODELO", .Var_Modelo)
+            If .Var_Modelo <> "" Then WhereGModelo = " WHERE MODELO IN (" & .Var_Modelo & ") "
+        End With
+    End Sub
+
+    Private Function FiltroIn(ByVal columna As String, ByVal valores As String) As String
+        If valores = "" Then Return ""
+        Return " AND " & columna & " IN (" & valores & ") "
+    End Function
+
+    ''' <summary>
+    ''' The #p table: the products of the selected countries in the user's segments (the segment
+    ''' prefixed with its position, "01 B-SEG", so that it sorts as the user's list), monitored in
+    ''' their country unless "show all", in the basket of a basket query, with the product filters.
+    ''' It keeps "INTO #p" as written: the CR and Market Name statements take it out to wrap it.
+    ''' </summary>
+    Private Function CalcularTablaProducto() As String
+        Dim Sql As String = ""
+        Dim segCol As String = UserInfo.segmentoColumn
+        Sql = Sql & "SELECT a.[pais],a.[id],RIGHT('00'+ ltrim(rtrim(str(seg.POSSEG))),2) + ' ' + a." & segCol & " AS segmento,"
+        Sql = Sql & "a.[marca],a.[modelo],a.[version],a.[modelyear],a.[bodytype],a.[plazas],a.[fuel],a.[traccion],a.[cambio],"
+        Sql = Sql & "a.[nptas],a.[num_velocidades],a.[acabados],a.[precio],a.[monitorizada_DE],a.[monitorizada_ES],"
+        Sql = Sql & "a.[monitorizada_FR],a.[monitorizada_GB],a.[monitorizada_IT],a.[monitorizada_PT],a.[monitorizada_RU],"
+        Sql = Sql & "a.[monitorizada_NE],a.[SEG1],a.[SEG2],a.[SEG3],a.[SEG4],a.[SEG5],a.[monitorizada_CR],a.[monitorizada_TR],"
+        Sql = Sql & "a.[co2],a.[cc],a.[cv] "
+        Sql = Sql & "INTO #p FROM " & UserInfo.tablaProducto & " a,"
+        Sql = Sql & "(SELECT SEGMENTO,POSSEG FROM dbo.usrSegmentos WHERE iduser='" & Replace(UserInfo.IdUser, "'", "''") & "') seg "
+        Sql = Sql & "WHERE a." & segCol & " = seg.SEGMENTO AND a.PAIS IN (" & VarProducto.Var_Pais & ") "
+        If VarProducto.Var_Segmento <> "" Then Sql = Sql & "AND a." & segCol & " IN (" & VarProducto.Var_Segmento & ") "
+        If Not VarProducto.ShowAll Then
+            Dim monitorizadas As New List(Of String)
+            For Each pais As String In Split(VarProducto.Var_Pais.Replace("'", ""), ",")
+                pais = Trim(pais)
+                If System.Text.RegularExpressions.Regex.IsMatch(pais, "^\w+$") Then monitorizadas.Add("(a.PAIS='" & pais & "' AND a.monitorizada_" & pais & "=1)")
+            Next
+            If monitorizadas.Count > 0 Then Sql = Sql & "AND (" & String.Join(" OR ", monitorizadas) & ") "
+        End If
+        If isBasketConsulta Then Sql = Sql & "AND a.ID IN (SELECT ID FROM #baskets) "
+        If VarProducto.Var_Pais.Contains("CR") Then Sql = Sql & WhereGSinModelo Else Sql = Sql & WhereG
+        Return Sql
+    End Function
+
+    Private Function SumaPonderada(ByVal campo As String) As String
+        Return "CASE WHEN SUM(M." & campo & ") IS NOT NULL THEN SUM(M." & campo & "*strCAMBIOMONEDAstrMAT*1.0) ELSE 0 END"
+    End Function
+
+    Private Function SumaPonderadaTipos(ByVal tipos() As String, ByVal sufijo As String) As String
+        Return String.Join(" + ", tipos.Select(Function(t) SumaPonderada(t & sufijo)))
+    End Function
+
+    Private Function is_Medida(ByVal nombre As String) As Boolean
+        Return InStr(1, VarCubo.VarCuboM, "'" & nombre & "'") <> 0
+    End Function
+
+    ''' <summary>
+    ''' The benefit measures of the cube as sums weighted by the registrations (SUM(amount per car *
+    ''' MAT), as PruebasAutoDeal and ConstruirSqlExcel_PricePisition compute beneficio and the
+    ''' groups), each named as its measure and ending in ",": the benefit of the sixteen types for
+    ''' Total APB, Total APB% and Effort, the brand, dealer and taxes parts, the benefit without taxes,
+    ''' the other contributions, brand plus dealer, the seven groups and each chosen type (and its _B,
+    ''' _D and _T part). Only the sums that #m holds for this selection are used. The pivot divides
+    ''' them by mat or precio (CampoDeMedida).
+    ''' </summary>
+    Private Function ConstruirSELECT_Benefit_Effort_PPAL_byTipo() As String
+        Dim Sql As String = ""
+        ' The same conditions as the SELECT of #m in PopulateRecordsetNew2017.
+        Dim hay As Boolean = is_Benefit() Or is_Effort() Or is_anyPROMO(False) Or is_anyGroupPROMO(False) Or is_MARFIX() Or is_MARVAR() Or is_MSBEST() Or is_MSDSC() Or is_MSBEST_percent() Or is_MSBEST_Price() Or is_MSDSC_percent() Or is_MSDSC_Price() Or is_APB_TAX_excl() Or is_Other_Contrib()
+        Dim hayB As Boolean = is_Brand() Or is_anyPROMO_BRAND(False) Or is_APB_TAX_excl() Or is_Other_Contrib() Or is_Promotions_Tax_excl()
+        Dim hayD As Boolean = is_Dealer() Or is_anyPROMO_DEALER(False) Or is_APB_TAX_excl() Or is_Other_Contrib() Or is_Promotions_Tax_excl()
+        Dim hayT As Boolean = is_Taxes() Or is_anyPROMO_TAXES(False) Or is_APB_TAX_excl() Or is_Other_Contrib() Or is_Promotions_Tax_excl()
+
+        Dim beneficio As String = "(" & SumaPonderadaTipos(TiposBeneficio, "") & ")"
+        Dim brand As String = "(" & SumaPonderadaTipos(TiposBeneficio, "_B") & ")"
+        Dim dealer As String = "(" & SumaPonderadaTipos(TiposBeneficio, "_D") & ")"
+        Dim taxes As String = "(" & SumaPonderadaTipos(TiposBeneficio, "_T") & ")"
+
+        If hay Then
+            If is_Medida("Total APB") Then Sql = Sql & beneficio & " AS [Total APB],"
+            If is_TotalAPB_percent() Then Sql = Sql & beneficio & " AS [Total APB%],"
+            If is_Effort() Then Sql = Sql & beneficio & " AS [Effort],"
+            For Each grupo As String() In GruposPromo
+                If is_Medida(grupo(0)) Then Sql = Sql & "(" & SumaPonderadaTipos(grupo.Skip(1).ToArray, "") & ") AS [" & grupo(0) & "],"
+            Next
+        End If
+        If hayB And is_Brand() Then Sql = Sql & brand & " AS [Total Brand],"
+        If hayD And is_Dealer() Then Sql = Sql & dealer & " AS [Total Dealer],"
+        If hayT And is_Taxes() Then Sql = Sql & taxes & " AS [Total Taxes],"
+        If hay And hayT And is_APB_TAX_excl() Then Sql = Sql & beneficio & " - " & taxes & " AS [APB TAX excl],"
+        If hay And hayB And hayD And hayT And is_Other_Contrib() Then Sql = Sql & beneficio & " - " & brand & " - " & dealer & " - " & taxes & " AS [Other.Contrib],"
+        If hayB And hayD And is_Promotions_Tax_excl() Then Sql = Sql & brand & " + " & dealer & " AS [Promotions Tax excl],"
+
+        ' Each type chosen on its own, and its brand, dealer and taxes parts. MARFIX, MARVAR, MSDSC
+        ' and MSBEST themselves are selected by PopulateRecordsetNew2017.
+        Dim sufijos() As String = {"", "_B", "_D", "_T"}
+        Dim haySufijo() As Boolean = {hay, hayB, hayD, hayT}
+        For Each tipo As String In TiposBeneficio.Concat({"MARFIX", "MARVAR", "MSDSC", "MSBEST"})
+            For i As Integer = 0 To sufijos.Length - 1
+                If i = 0 AndAlso Not TiposBeneficio.Contains(tipo) Then Continue For
+                If haySufijo(i) AndAlso is_Medida(tipo & sufijos(i)) Then Sql = Sql & SumaPonderada(tipo & sufijos(i)) & " AS [" & tipo & sufijos(i) & "],"
+            Next
+        Next
+
+        Return Sql
+    End Function
+
+    ''' <summary>
+    ''' How the pivot shows a measure from the columns of the cube: it returns the column summed
+    ''' and in tipo how: "SUM" the sum (Regist., Effort), "MAT" per car, the sum over the sum of mat
+    ''' (the amounts), "PRECIO" the sum over the sum of precio (the % measures, as a fraction) and
+    ''' "PRICE" the price after the amount, (sum of precio - sum) over the sum of mat.
+    ''' </summary>
+    Public Function CampoDeMedida(ByVal medida As String, ByRef tipo As String) As String
+        Select Case medida
+            Case "Regist."
+                tipo = "SUM" : Return "mat"
+            Case "Effort"
+                tipo = "SUM" : Return medida
+            Case "Total APB%"
+                tipo = "PRECIO" : Return medida
+            Case "MSDSC%", "MSBEST%"
+                tipo = "PRECIO" : Return medida.Replace("%", "")
+            Case "MSDSC Price", "MSBEST Price"
+                tipo = "PRICE" : Return medida.Replace(" Price", "")
+        End Select
+        tipo = "MAT"
+        Return medida
+    End Function
+
+    ''' <summary>
+    ''' CustomSummary of the cube's ratio measures (data fields with SummaryType Custom and the
+    ''' measure's name in Tag): the ratio of the sums over the rows of the cell, as CampoDeMedida
+    ''' says. A divisor of 0 leaves the cell empty.
+    ''' </summary>
+    Public Sub Pgrid_CustomSummaryCubo(ByVal sender As Object, ByVal e As DevExpress.XtraPivotGrid.PivotGridCustomSummaryEventArgs)
+        If e.DataField Is Nothing OrElse e.DataField.Tag Is Nothing Then Exit Sub
+        Dim tipo As String = ""
+        Dim campo As String = CampoDeMedida(e.DataField.Tag.ToString, tipo)
+        If tipo = "SUM" Then Exit Sub
+        Dim suma As Double, mat As Double, precio As Double
+        Try
+            Dim pdds As DevExpress.XtraPivotGrid.PivotDrillDownDataSource = e.CreateDrillDownDataSource()
+            For i As Integer = 0 To pdds.RowCount - 1
+                suma += ValorNumerico(pdds(i)(campo))
+                mat += ValorNumerico(pdds(i)("mat"))
+                precio += ValorNumerico(pdds(i)("precio"))
+            Next
+        Catch ex As Exception
+            Exit Sub
+        End Try
+        Select Case tipo
+            Case "PRECIO"
+                If precio <> 0 Then e.CustomValue = suma / precio
+            Case "PRICE"
+                If mat <> 0 Then e.CustomValue = (precio - suma) / mat
+            Case Else
+                If mat <> 0 Then e.CustomValue = suma / mat
+        End Select
+    End Sub
+
+    Private Function ValorNumerico(ByVal valor As Object) As Double
+        If valor Is Nothing OrElse IsDBNull(valor) Then Return 0
+        Return CDbl(valor)
+    End Function
+
 
 End Module

@@ -581,4 +581,85 @@ Partial Public Class frmInformesDev
 
         End Try
     End Sub
+    ''' <summary>
+    ''' The pivot grid of the selected tab (the tab's first control), or Nothing on the Help tab or
+    ''' when no tab is open.
+    ''' </summary>
+    Private Function PivotGridActual() As PivotGridControl
+        DevTab = XtraTab.SelectedTabPage
+        If DevTab Is Nothing OrElse DevTab.Text = "Help" OrElse DevTab.Controls.Count = 0 Then Return Nothing
+        Return TryCast(DevTab.Controls(0), PivotGridControl)
+    End Function
+    ''' <summary>
+    ''' Loads the cube information of the selected tab: the text of its INFORMATION_CUBE field (the
+    ''' selection the report was made from, as GetFooterCube writes it) is kept in the tab's Tag and
+    ''' shown as the tab's tooltip. A tab without that field gets no information.
+    ''' </summary>
+    Public Sub cargarInformationInCube()
+        Try
+            Dim pgrid As PivotGridControl = PivotGridActual()
+            If pgrid Is Nothing Then Exit Sub
+            Dim info As String = GetFooterCube(pgrid)
+            DevTab.Tag = New InfoGrid With {.lstInfo = info}
+            DevTab.ToolTipText = info
+        Catch ex As Exception
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Opens a saved cube (.pelravelCube) in a new tab. The folder is remembered as for the exports.
+    ''' </summary>
+    Private Sub BtnAbrir_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BtnAbrir.ItemClick
+        Dim OpenDialog As New OpenFileDialog
+        OpenDialog.DefaultExt = "pelravelCube"
+        OpenDialog.Filter = "Cube files (*.pelravelCube)|*.pelravelCube"
+        OpenDialog.InitialDirectory = GetSetting("360 Analyzer Tool", "USUARIO", "DirInformes", My.Computer.FileSystem.SpecialDirectories.MyDocuments)
+        If OpenDialog.ShowDialog() = DialogResult.OK Then
+            SaveSetting("360 Analyzer Tool", "USUARIO", "DirInformes", Path.GetDirectoryName(OpenDialog.FileName))
+            AbrirCuboDev(OpenDialog.FileName, "", False)
+        End If
+    End Sub
+    ''' <summary>
+    ''' Saves the selected tab's pivot grid (data, layout and INFORMATION_CUBE) to a .pelravelCube file.
+    ''' </summary>
+    Private Sub BtnSave_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BtnSave.ItemClick
+        Dim pgrid As PivotGridControl = PivotGridActual()
+        If pgrid Is Nothing Then Exit Sub
+        Dim SaveDialog As New SaveFileDialog
+        SaveDialog.DefaultExt = "pelravelCube"
+        SaveDialog.Filter = "Cube files (*.pelravelCube)|*.pelravelCube"
+        SaveDialog.FileName = DevTab.Text
+        SaveDialog.InitialDirectory = GetSetting("360 Analyzer Tool", "USUARIO", "DirInformes", My.Computer.FileSystem.SpecialDirectories.MyDocuments)
+        If SaveDialog.ShowDialog() = DialogResult.OK Then
+            SaveSetting("360 Analyzer Tool", "USUARIO", "DirInformes", Path.GetDirectoryName(SaveDialog.FileName))
+            Cursor.Current = Cursors.WaitCursor
+            Try
+                pgrid.SavePivotGridToFile(SaveDialog.FileName, True)
+            Catch ex As Exception
+                MsgBox(ex.Message, MsgBoxStyle.Critical, "360 Analyzer Tool")
+            End Try
+            Cursor.Current = Cursors.Default
+        End If
+    End Sub
+    ''' <summary>
+    ''' Print preview (with printing) of the selected tab's pivot grid, landscape and one page wide,
+    ''' with the cube information as footer when the user's option asks for it.
+    ''' </summary>
+    Private Sub BtnPrint_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BtnPrint.ItemClick
+        Dim pgrid As PivotGridControl = PivotGridActual()
+        If pgrid Is Nothing Then Exit Sub
+        Try
+            Dim composite As New DevExpress.XtraPrintingLinks.CompositeLink(New DevExpress.XtraPrinting.PrintingSystem())
+            Dim link As New DevExpress.XtraPrinting.PrintableComponentLink()
+            link.Component = pgrid
+            If UserInfo.ExportInformacionCubo Then
+                AddHandler link.CreateReportFooterArea, AddressOf printaleComponentLink_CreateReportFooterArea
+            End If
+            composite.Links.Add(link)
+            composite.Landscape = True
+            composite.PrintingSystem.Document.AutoFitToPagesWidth = 1
+            composite.ShowRibbonPreviewDialog(Me.LookAndFeel)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "360 Analyzer Tool")
+        End Try
+    End Sub
 End Class

@@ -570,4 +570,165 @@ Partial Public Class frmInformesDev
 
     End Sub
 
+    ''' <summary>
+    ''' Exports the plain table of the grid's values: one column per row field, then one per cell
+    ''' column (named by its column field values, and its data field when there are several), one row
+    ''' per cell row. Totals and grand totals are left out, except the grand total that is the only
+    ''' column (no column fields) or row (no row fields). format is "XLS" or "XLSX".
+    ''' </summary>
+    Public Sub ExportSinFormato3(ByVal grid As PivotGridControl, ByVal format As String)
+        Dim ext As String = format.ToLower()
+        Dim document As New SaveFileDialog
+        document.DefaultExt = ext
+        document.Filter = format & " files (*." & ext & ")|*." & ext
+        document.InitialDirectory = GetSetting("360 Analyzer Tool", "USUARIO", "DirInformes", My.Computer.FileSystem.SpecialDirectories.MyDocuments)
+        If document.ShowDialog <> Windows.Forms.DialogResult.OK Then Exit Sub
+        Dim ExportFilePath As String = document.FileName
+        SaveSetting("360 Analyzer Tool", "USUARIO", "DirInformes", IO.Path.GetDirectoryName(ExportFilePath))
+        EscribirSinFormato(grid, ExportFilePath, format)
+        If File.Exists(ExportFilePath) Then
+            Process.Start(ExportFilePath)
+        End If
+    End Sub
+
+    ''' <summary>Writes the plain table of ExportSinFormato3 to fichero, as XLSX when format is "XLSX", else XLS.</summary>
+    Friend Sub EscribirSinFormato(ByVal grid As PivotGridControl, ByVal fichero As String, ByVal format As String)
+        Dim rowFields As List(Of PivotGridField) = grid.GetFieldsByArea(PivotArea.RowArea)
+        Dim colFields As List(Of PivotGridField) = grid.GetFieldsByArea(PivotArea.ColumnArea)
+        Dim dataFields As List(Of PivotGridField) = grid.GetFieldsByArea(PivotArea.DataArea)
+        Dim filas As New List(Of Integer), columnas As New List(Of Integer)
+        For r As Integer = 0 To grid.Cells.RowCount - 1
+            Dim t As PivotGridValueType = grid.Cells.GetCellInfo(0, r).RowValueType
+            If t = PivotGridValueType.Value OrElse (rowFields.Count = 0 AndAlso t = PivotGridValueType.GrandTotal) Then filas.Add(r)
+        Next
+        For c As Integer = 0 To grid.Cells.ColumnCount - 1
+            Dim t As PivotGridValueType = grid.Cells.GetCellInfo(c, 0).ColumnValueType
+            If t = PivotGridValueType.Value OrElse (colFields.Count = 0 AndAlso t = PivotGridValueType.GrandTotal) Then columnas.Add(c)
+        Next
+
+        Using book As New DevExpress.Spreadsheet.Workbook()
+            Dim sheet As DevExpress.Spreadsheet.Worksheet = book.Worksheets(0)
+            sheet.Name = "Data"
+            For i As Integer = 0 To rowFields.Count - 1
+                sheet.Cells(0, i).Value = rowFields(i).ToString()
+            Next
+            For j As Integer = 0 To columnas.Count - 1
+                Dim cell As PivotCellEventArgs = grid.Cells.GetCellInfo(columnas(j), filas.FirstOrDefault())
+                Dim partes As New List(Of String)
+                For Each f As PivotGridField In colFields
+                    partes.Add(Convert.ToString(cell.GetFieldValue(f)))
+                Next
+                If (dataFields.Count > 1 OrElse partes.Count = 0) AndAlso cell.DataField IsNot Nothing Then partes.Add(cell.DataField.ToString())
+                sheet.Cells(0, rowFields.Count + j).Value = String.Join(" | ", partes)
+            Next
+            For i As Integer = 0 To filas.Count - 1
+                For k As Integer = 0 To rowFields.Count - 1
+                    sheet.Cells(i + 1, k).Value = grid.Cells.GetCellInfo(0, filas(i)).GetFieldValue(rowFields(k))
+                Next
+                For j As Integer = 0 To columnas.Count - 1
+                    Dim v As Object = grid.Cells.GetCellInfo(columnas(j), filas(i)).Value
+                    If v IsNot Nothing AndAlso Not IsDBNull(v) Then sheet.Cells(i + 1, rowFields.Count + j).Value = v
+                Next
+            Next
+            ' The cube information goes under the table when the user's option asks for it.
+            If UserInfo.ExportInformacionCubo Then
+                Dim lineas() As String = GetFooterCube(grid).Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+                For i As Integer = 0 To lineas.Length - 1
+                    sheet.Cells(filas.Count + 2 + i, 0).Value = lineas(i)
+                Next
+            End If
+            book.SaveDocument(fichero, If(format = "XLSX", DevExpress.Spreadsheet.DocumentFormat.Xlsx, DevExpress.Spreadsheet.DocumentFormat.Xls))
+        End Using
+    End Sub
+
+    ''' <summary>Rotates the selected tab's grid: the row fields go to the columns and the column fields to the rows.</summary>
+    Private Sub BtnRotate_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BtnRotate.ItemClick
+        Dim PGrid As PivotGridControl = PivotGridActual()
+        If PGrid Is Nothing Then Exit Sub
+        Dim filas As List(Of PivotGridField) = PGrid.GetFieldsByArea(PivotArea.RowArea)
+        Dim columnas As List(Of PivotGridField) = PGrid.GetFieldsByArea(PivotArea.ColumnArea)
+        PGrid.BeginUpdate()
+        For Each f As PivotGridField In filas
+            f.Area = PivotArea.ColumnArea
+        Next
+        For Each f As PivotGridField In columnas
+            f.Area = PivotArea.RowArea
+        Next
+        PGrid.EndUpdate()
+    End Sub
+
+    Private Sub BtnCollapse_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BtnCollapse.ItemClick
+        Dim PGrid As PivotGridControl = PivotGridActual()
+        If PGrid IsNot Nothing Then PGrid.CollapseAll()
+    End Sub
+
+    Private Sub BtnExpand_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BtnExpand.ItemClick
+        Dim PGrid As PivotGridControl = PivotGridActual()
+        If PGrid IsNot Nothing Then PGrid.ExpandAll()
+    End Sub
+
+    ''' <summary>Sorts the rows by the values of the selected cell's column (largest first; again: smallest first).</summary>
+    Private Sub BtnOrdenarAbajo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BtnOrdenarAbajo.ItemClick
+        OrdenarPorCelda(True)
+    End Sub
+
+    ''' <summary>Sorts the columns by the values of the selected cell's row.</summary>
+    Private Sub BtnOrdenDer_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BtnOrdenDer.ItemClick
+        OrdenarPorCelda(False)
+    End Sub
+
+    ''' <summary>
+    ''' Sorts the row fields (porFilas) or the column fields by the summary of the selected cell's
+    ''' data field, restricted to the selected cell's column (or row) values.
+    ''' </summary>
+    Private Sub OrdenarPorCelda(ByVal porFilas As Boolean)
+        Dim PGrid As PivotGridControl = PivotGridActual()
+        If PGrid Is Nothing OrElse PGrid.Cells.RowCount = 0 OrElse PGrid.Cells.ColumnCount = 0 Then Exit Sub
+        Dim sel As Rectangle = PGrid.Cells.Selection
+        Dim celda As Point = If(sel.Width > 0 AndAlso sel.Height > 0, sel.Location, PGrid.Cells.FocusedCell)
+        Dim info As PivotCellEventArgs = PGrid.Cells.GetCellInfo(celda.X, celda.Y)
+        If info.DataField Is Nothing Then Exit Sub
+        Dim campos As List(Of PivotGridField) = PGrid.GetFieldsByArea(If(porFilas, PivotArea.RowArea, PivotArea.ColumnArea))
+        Dim condiciones() As PivotGridField = If(porFilas, info.GetColumnFields(), info.GetRowFields())
+        If campos.Count = 0 Then Exit Sub
+        ' A second click on the same sort turns it round.
+        Dim orden As PivotSortOrder = PivotSortOrder.Descending
+        If campos(0).SortBySummaryInfo.Field Is info.DataField AndAlso campos(0).SortOrder = PivotSortOrder.Descending Then orden = PivotSortOrder.Ascending
+        PGrid.BeginUpdate()
+        For Each f As PivotGridField In campos
+            f.SortBySummaryInfo.Field = info.DataField
+            f.SortBySummaryInfo.Conditions.Clear()
+            For Each c As PivotGridField In condiciones
+                f.SortBySummaryInfo.Conditions.Add(New PivotGridFieldSortCondition(c, info.GetFieldValue(c)))
+            Next
+            f.SortOrder = orden
+        Next
+        PGrid.EndUpdate()
+    End Sub
+
+    ''' <summary>Removes every sort: the fields go back to their values in ascending order.</summary>
+    Private Sub BtnQuitarOrden_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BtnQuitarOrden.ItemClick
+        Dim PGrid As PivotGridControl = PivotGridActual()
+        If PGrid Is Nothing Then Exit Sub
+        PGrid.BeginUpdate()
+        For Each f As PivotGridField In PGrid.Fields
+            f.SortBySummaryInfo.Conditions.Clear()
+            f.SortBySummaryInfo.Reset()
+            f.SortOrder = PivotSortOrder.Ascending
+        Next
+        PGrid.EndUpdate()
+    End Sub
+
+    ''' <summary>Shows or hides the totals and grand totals of rows and columns.</summary>
+    Private Sub btnTotals_ItemClick(sender As Object, e As ItemClickEventArgs) Handles btnTotals.ItemClick
+        Dim PGrid As PivotGridControl = PivotGridActual()
+        If PGrid Is Nothing Then Exit Sub
+        Dim mostrar As Boolean = Not PGrid.OptionsView.ShowRowTotals
+        PGrid.BeginUpdate()
+        PGrid.OptionsView.ShowRowTotals = mostrar
+        PGrid.OptionsView.ShowColumnTotals = mostrar
+        PGrid.OptionsView.ShowRowGrandTotals = mostrar
+        PGrid.OptionsView.ShowColumnGrandTotals = mostrar
+        PGrid.EndUpdate()
+    End Sub
 End Class

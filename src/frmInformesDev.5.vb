@@ -288,4 +288,100 @@ Partial Public Class frmInformesDev
         ChartDev.Legend.Visibility = Not chkLeyend.Checked
     End Sub
 
+#Region "Opciones del gráfico"
+
+    ''' <summary>
+    ''' Shows or hides the chart group. Shown, the chart draws the selected tab's pivot grid with the
+    ''' chart options of the group.
+    ''' </summary>
+    Private Sub ChkGraphics_CheckedChanged(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles ChkGraphics.CheckedChanged
+        GrpChart.Visible = ChkGraphics.Checked
+        If Not ChkGraphics.Checked Then Exit Sub
+        Dim grid As PivotGridControl = PivotGridActual()
+        If grid Is Nothing Then Exit Sub
+        ChartDev.Series.Clear()
+        ChartDev.DataSource = grid
+        OpcionesGrafico(grid)
+        CmbChart_SelectedIndexChanged(Nothing, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Sets the chart type that CmbChart holds on every series of ChartDev, then puts back what
+    ''' depends on the series: point labels, the percent patterns and zero line, the moving average.
+    ''' </summary>
+    Public Sub CmbChart_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CmbChart.SelectedIndexChanged
+        Try
+            ' The grid's chart options may have changed since the chart last read its data.
+            ChartDev.RefreshData()
+            Dim vista As ViewType
+            Select Case CStr(CmbChart.SelectedItem)
+                Case "Lines"
+                    vista = ViewType.Line
+                Case "Splines"
+                    vista = ViewType.Spline
+                Case "Areas"
+                    vista = ViewType.Area
+                Case "Points"
+                    vista = ViewType.Point
+                Case "Pie"
+                    vista = ViewType.Pie
+                Case Else
+                    vista = ViewType.Bar
+            End Select
+            ChartDev.SeriesTemplate.ChangeView(vista)
+            ChartDev.SeriesTemplate.LabelsVisibility = If(ChkPoints.Checked, DefaultBoolean.True, DefaultBoolean.False)
+            CheckEdit1_CheckedChanged(Nothing, Nothing)
+            AñadirMedidaMovil(chkMedMovil.Checked)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>Point labels on or off.</summary>
+    Private Sub ChkPoints_CheckedChanged(sender As Object, e As EventArgs) Handles ChkPoints.CheckedChanged
+        Try
+            ChartDev.SeriesTemplate.LabelsVisibility = If(ChkPoints.Checked, DefaultBoolean.True, DefaultBoolean.False)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>Series from the grid's columns (checked) or from its rows.</summary>
+    Private Sub ChkSeries_CheckedChanged(sender As Object, e As EventArgs) Handles ChkSeries.CheckedChanged
+        Try
+            Dim grid As PivotGridControl = PivotGridActual()
+            If grid Is Nothing Then Exit Sub
+            grid.OptionsChartDataSource.ProvideDataByColumns = ChkSeries.Checked
+            ChartDev.RefreshData()
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>Adds (show) or removes the line at 0 on the value axis.</summary>
+    Public Sub AñadirLineadeCero(ByVal show As Boolean)
+        Dim diagram As XYDiagram = TryCast(ChartDev.Diagram, XYDiagram)
+        If diagram Is Nothing Then Exit Sub
+        For Each linea As ConstantLine In diagram.AxisY.ConstantLines.Cast(Of ConstantLine)().ToList()
+            If linea.Name = "Zero" Then diagram.AxisY.ConstantLines.Remove(linea)
+        Next
+        If show Then
+            diagram.AxisY.ConstantLines.Add(New ConstantLine("Zero", 0))
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Adds (show) a simple moving average of spinMedMov's period to the series template's view, so
+    ''' that every series made from the grid draws one, or removes it.
+    ''' </summary>
+    Public Sub AñadirMedidaMovil(ByVal show As Boolean)
+        Dim view As XYDiagram2DSeriesViewBase = TryCast(ChartDev.SeriesTemplate.View, XYDiagram2DSeriesViewBase)
+        If view Is Nothing Then Exit Sub
+        For Each media As MovingAverage In view.Indicators.OfType(Of MovingAverage)().ToList()
+            view.Indicators.Remove(media)
+        Next
+        If show Then
+            Dim periodo As Integer = Math.Max(2, CInt(spinMedMov.Value))
+            view.Indicators.Add(New SimpleMovingAverage With {.Name = "Moving average (" & periodo & ")", .PointsCount = periodo})
+        End If
+    End Sub
+
+#End Region
 End Class

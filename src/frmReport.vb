@@ -330,4 +330,118 @@ Partial Public Class frmReport
 
 
     End Sub
+
+    ' The workbook rows of the categories and of the sum, handed out by each export (0: the
+    ' category's header is hidden). Fields, not locals: PintarControl reads them.
+    Private filaMARFIX, filaMARVAR, filaMSDSC, filaMSBEST, filaDSC, filaSTOCK, filaAFSAL, filaEXTRA, filaGOVMT, filaINS, filaOFFER As Integer
+    Private filaPRICE, filaTEST, filaFINAN, filaLEAS, filaTRADN, filaSCRAP, filaDEMO, filaRGALL, filaBONUS, filaNOPRO, filaSUMA As Integer
+
+    ' The headers in the order of DatosVersion.Tipos.
+    Private Function Cabeceras() As GroupControl()
+        Return {grpTitMarfix, grpTitMarvar, grpTitMsdsc, grpTitMsbest, grpTitDsc, grpTitStock, grpTitAfsal, grpTitExtra, grpTitGovmt, grpTitIns, grpTitOffer,
+                grpTitPrice, grpTitTest, grpTitFinan, grpTitLeas, grpTitTradn, grpTitScrap, grpTitDemo, grpTitRgall, grpTitBonus, grpTitNopro}
+    End Function
+
+    Private Function Paneles() As DatosVersion()
+        Return {DV1, DV2, DV3, DV4, DV5, DV6, DV7, DV8, DV9, DV10, DV11, DV12}
+    End Function
+
+    ''' <summary>
+    ''' Shows the report for the versions of the version list's popup (frmSeleccion
+    ''' Dev_LstVersion_MouseUp): the clicked version first, then the other selected ones, up to
+    ''' twelve, one panel each. Their promotions come from UserInfo.tablaPromociones in the
+    ''' selected countries (VarProducto.Var_Pais) and period (VarConsultas): per type X the amount
+    ''' per car X weighted by registrations (MAT) over the rows that have the type, and its
+    ''' brand, dealer and taxes parts X_B, X_D, X_T. The margins (MARFIX, MARVAR) and mystery
+    ''' shopping (MSDSC, MSBEST) rows show only to users with access to them (usrAccessPromos;
+    ''' mystery shopping also needs UserInfo.accessMysteryShopping); every other type always has
+    ''' its row, since the export labels all of them. NOPRO has no column: its row stays empty.
+    ''' </summary>
+    Public Sub MostrarVersiones(pulsada As String, seleccionadas As IEnumerable(Of String))
+        If String.IsNullOrEmpty(VarConsultas.FechaDesdeFormat2) Then
+            MsgBox("Some time selection is missing", MsgBoxStyle.Critical, "360 Analyzer Tool")
+            Exit Sub
+        End If
+        Dim versiones = {pulsada}.Concat(seleccionadas.Where(Function(v) v <> pulsada)).Take(12).ToList()
+        Dim q = Function(s As String) "'" & Replace(s, "'", "''") & "'"
+        Dim cols As New System.Text.StringBuilder
+        For Each t In DatosVersion.Tipos.Where(Function(x) x <> "NOPRO")
+            For Each c In {t, t & "_B", t & "_D", t & "_T"}
+                cols.AppendFormat(", SUM({0} * MAT) / NULLIF(SUM(CASE WHEN {1} IS NOT NULL THEN MAT END), 0) AS {0}", c, t)
+            Next
+        Next
+        Dim sql As String = String.Format("SELECT VERSION, MAX(MARCA) AS MARCA, MAX(MODELO) AS MODELO, AVG(PRECIO) AS PRECIO{0} FROM {1} WHERE PAIS IN ({2}) " &
+                                          "AND FECHA BETWEEN '{3}' AND '{4}' AND VERSION IN ({5}) GROUP BY VERSION ", cols, UserInfo.tablaPromociones,
+                                          VarProducto.Var_Pais, VarConsultas.FechaDesdeFormat2, VarConsultas.FechaHastaFormat2, String.Join(",", versiones.Select(q)))
+        sql &= "SELECT dimmed FROM usrAccessPromos WHERE IdUser = " & q(UserInfo.IdUser)
+        sql &= " SELECT CONF_CODIGO, CONF_DESCRIPCION FROM Configuracion WHERE CONF_TIPO_DATO = 'Tipo_Promocion'"
+        Dim ds As DataSet = WebDs.MyReader(sql, True, "SERVICE_KEY_PLACEHOLDER", "Table")
+
+        Dim acceso As New List(Of String)
+        For Each r As DataRow In ds.Tables("Table1").Rows
+            acceso.Add(r(0).ToString.ToUpper)
+        Next
+        Dim cab = Cabeceras()
+        For Each r As DataRow In ds.Tables("Table2").Rows
+            Dim i = Array.IndexOf(DatosVersion.Tipos, r(0).ToString.ToUpper)
+            If i >= 0 Then cab(i).Controls(0).Text = r(1).ToString
+        Next
+        Dim pan = Paneles(), y = DV1.Top + DatosVersion.AltoCabecera
+        For i = 0 To pan.Length - 1
+            pan(i).Visible = i < versiones.Count
+            If i >= versiones.Count Then Continue For
+            Dim fila As DataRow = Nothing
+            For Each r As DataRow In ds.Tables("Table").Rows
+                If r("VERSION").ToString = versiones(i) Then fila = r
+            Next
+            pan(i).Cargar(versiones(i), fila)
+        Next
+        ' Stacks the shown headers (and each panel its rows) at AltoFila, closing the hidden rows' gaps.
+        For i = 0 To cab.Length - 1
+            Dim t = DatosVersion.Tipos(i)
+            Dim mostrar = Array.IndexOf({"MARFIX", "MARVAR", "MSDSC", "MSBEST"}, t) < 0 OrElse
+                          (acceso.Contains(t) AndAlso (Not t.StartsWith("MS") OrElse UserInfo.accessMysteryShopping <> ""))
+            cab(i).Visible = mostrar
+            If mostrar Then cab(i).Top = y : y += DatosVersion.AltoFila
+            For Each p In pan
+                p.MostrarFila(t, mostrar)
+            Next
+        Next
+        Text = String.Format("Versions report - {0} - {1:MM/yyyy} to {2:MM/yyyy}", Replace(VarProducto.Var_Pais, "'", ""), VarConsultas.FechaDesdeFormat, VarConsultas.FechaHastaFormat)
+        Show()
+        ' Once shown (and scaled), the form takes the shown panels' size within the screen; it scrolls beyond.
+        Dim area = Screen.FromControl(Me).WorkingArea, ultimo = pan(versiones.Count - 1)
+        ClientSize = New Size(Math.Min(area.Width - 16, ultimo.Right + 8), Math.Min(area.Height - 40, ultimo.Bottom + 8))
+        CenterToScreen()
+    End Sub
+
+    ''' <summary>
+    ''' Writes one panel into its column of the report's first sheet: brand and model, version and
+    ''' average list price in rows 1 to 3, the amount per car of each shown type in the type's row
+    ''' (fila..., empty where the version has none), and the sum of the benefit types in row
+    ''' filaSUMA (labelled TOTAL in column B).
+    ''' </summary>
+    Private Sub PintarControl(book As Microsoft.Office.Interop.Excel.Workbook, panel As DatosVersion, column As Integer)
+        Dim filas As Integer() = {filaMARFIX, filaMARVAR, filaMSDSC, filaMSBEST, filaDSC, filaSTOCK, filaAFSAL, filaEXTRA, filaGOVMT, filaINS, filaOFFER,
+                                  filaPRICE, filaTEST, filaFINAN, filaLEAS, filaTRADN, filaSCRAP, filaDEMO, filaRGALL, filaBONUS, filaNOPRO}
+        Dim hoja As Object = book.Sheets(1)
+        hoja.Cells(1, column) = (panel.Marca & " " & panel.Modelo).Trim
+        hoja.Cells(2, column) = panel.Version
+        hoja.Cells(3, column) = panel.Precio
+        For i = 0 To filas.Length - 1
+            If filas(i) > 0 Then hoja.Cells(filas(i), column) = panel.Valor(DatosVersion.Tipos(i))
+        Next
+        hoja.Cells(filaSUMA, 2) = "TOTAL"
+        hoja.Cells(filaSUMA, column) = panel.Suma
+        hoja.Columns(column).ColumnWidth = 22
+        With hoja.Range(hoja.Cells(1, column), hoja.Cells(filaSUMA, column))
+            .HorizontalAlignment = Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignCenter
+            .Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeLeft).Weight = Microsoft.Office.Interop.Excel.XlBorderWeight.xlThin
+            .Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeRight).Weight = Microsoft.Office.Interop.Excel.XlBorderWeight.xlThin
+        End With
+        hoja.Range(hoja.Cells(3, column), hoja.Cells(filaSUMA, column)).NumberFormat = "#,##0"
+        hoja.Range(hoja.Cells(1, column), hoja.Cells(2, column)).Font.Bold = True
+        hoja.Cells(2, column).WrapText = True
+        hoja.Cells(filaSUMA, column).Font.Bold = True
+    End Sub
 End Class

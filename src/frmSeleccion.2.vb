@@ -696,4 +696,193 @@ Partial Public Class frmSeleccion
 
 #End Region
 
+#Region "Cascada de producto"
+
+    ''' <summary>
+    ''' The product list that a name of lstList names, found without regard to case (so
+    ''' "Dev_LstBodytype" finds Dev_LstBodyType), with the product-table column it lists in
+    ''' columna. Nothing for a name outside the cascade.
+    ''' </summary>
+    Private Function ListaProducto(nombre As String, Optional ByRef columna As String = "") As ListBoxControl
+        Select Case LCase(Trim(nombre))
+            Case "dev_lstpais" : columna = "pais" : Return Dev_LstPais
+            Case "dev_lstsegmento" : columna = UserInfo.segmentoColumn : Return Dev_LstSegmento
+            Case "dev_lstmarca" : columna = "marca" : Return Dev_LstMarca
+            Case "dev_lstmodelo" : columna = "modelo" : Return Dev_LstModelo
+            Case "dev_lstbodytype" : columna = "bodytype" : Return Dev_LstBodyType
+            Case "dev_lstfuel" : columna = "fuel" : Return Dev_LstFuel
+            Case "dev_lstpuertas" : columna = "nptas" : Return Dev_LstPuertas
+            Case "dev_lsttraccion" : columna = "traccion" : Return Dev_LstTraccion
+            Case "dev_lstmodelyear" : columna = "modelyear" : Return Dev_LstModelYear
+            Case "dev_lstco2" : columna = "co2" : Return Dev_LstCo2
+            Case "dev_lstcc" : columna = "cc" : Return Dev_LstCC
+            Case "dev_lstcv" : columna = "cv" : Return Dev_LstCV
+            Case "dev_lstcambio" : columna = "cambio" : Return Dev_LstCambio
+            Case "dev_lstplazas" : columna = "plazas" : Return Dev_LstPlazas
+            Case "dev_lstvelocidades" : columna = "num_velocidades" : Return Dev_LstVelocidades
+            Case "dev_lstacabados" : columna = "acabados" : Return Dev_LstAcabados
+            Case "dev_lstversion" : columna = "version" : Return Dev_LstVersion
+        End Select
+        Return Nothing
+    End Function
+
+    Private Function ValoresSeleccionados(lst As ListBoxControl) As List(Of String)
+        Dim valores As New List(Of String)
+        For Each item As Object In lst.SelectedItems
+            valores.Add(item.ToString)
+        Next
+        Return valores
+    End Function
+
+    ''' <summary>"Show all": the lists (and the report) also take the versions that are not
+    ''' monitored in their country (monitorizada_XX = 0).</summary>
+    Private Function MostrarTodasMarcado() As Boolean
+        Dim marcado As Boolean = False
+        If BarChkMostrarTodas.EditValue IsNot Nothing Then Boolean.TryParse(BarChkMostrarTodas.EditValue.ToString, marcado)
+        Return marcado
+    End Function
+
+    ''' <summary>The user's markets (usrMercados); with pounds only GB, as cargarPaises lists them.</summary>
+    Private Function PaisesUsuario() As List(Of String)
+        Dim strSQL As String = "SELECT Mercados FROM dbo.usrMercados WHERE IdUser='" & Replace(UserInfo.IdUser, "'", "''") & "'"
+        If chkPounds.Checked Then strSQL &= " AND Mercados='GB'"
+        Dim ds As DataSet = WebDs.MyReader(strSQL & " ORDER BY 1", True, "SERVICE_KEY_PLACEHOLDER", "Table")
+        Return ds.Tables("Table").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString.Trim).ToList
+    End Function
+
+    ''' <summary>The codes of the selected countries (items are codes or, after a saved query is
+    ''' loaded, names); with none selected, all the user's markets.</summary>
+    Private Function CodigosPais() As List(Of String)
+        Dim codigos As List(Of String) = ValoresSeleccionados(Dev_LstPais).Select(Function(p) GetCodigoPais(p)).ToList
+        If codigos.Count = 0 Then codigos = PaisesUsuario()
+        Return codigos
+    End Function
+
+    ''' <summary>
+    ''' The conditions on the product table for the list at position posicion of lstList: the
+    ''' selected countries (else the user's markets), monitored versions unless "show all", the
+    ''' user's segments and brands, and the selections of every list above it.
+    ''' </summary>
+    Private Function FiltroProducto(posicion As Integer) As String
+        Dim aLst As String() = Split(lstList, ",")
+        Dim condiciones As New List(Of String)
+        Dim paises As List(Of String) = If(posicion > 0, CodigosPais(), PaisesUsuario())
+        If paises.Count > 0 Then
+            condiciones.Add("pais IN (" & ListaSql(paises) & ")")
+            If Not MostrarTodasMarcado() Then
+                Dim monitorizadas = paises.Where(Function(p) System.Text.RegularExpressions.Regex.IsMatch(p, "^\w+$")).Select(Function(p) String.Format("(pais='{0}' AND monitorizada_{0}=1)", p))
+                If monitorizadas.Any Then condiciones.Add("(" & String.Join(" OR ", monitorizadas) & ")")
+            End If
+        End If
+        If Not UserInfo.accessCanales Then
+            condiciones.Add(String.Format("{0} IN (SELECT SEGMENTO FROM dbo.usrSegmentos WHERE IdUser='{1}')", UserInfo.segmentoColumn, Replace(UserInfo.IdUser, "'", "''")))
+        End If
+        If UserInfo.marcasAccess <> "" Then condiciones.Add("marca IN (" & UserInfo.marcasAccess & ")")
+        For i As Integer = 1 To posicion - 1
+            Dim columna As String = ""
+            Dim lst As ListBoxControl = ListaProducto(aLst(i), columna)
+            If lst Is Nothing Then Continue For
+            Dim valores As List(Of String) = ValoresSeleccionados(lst)
+            If valores.Count > 0 Then condiciones.Add(columna & " IN (" & ListaSql(valores) & ")")
+        Next
+        Return String.Join(" AND ", condiciones)
+    End Function
+
+    ''' <summary>Fills the list at position posicion of lstList with the distinct values that
+    ''' FiltroProducto allows, nothing selected.</summary>
+    Private Sub LlenarListaProducto(posicion As Integer)
+        Dim columna As String = ""
+        Dim lst As ListBoxControl = ListaProducto(Split(lstList, ",")(posicion), columna)
+        If lst Is Nothing Then Exit Sub
+        Dim strSQL As String = String.Format("SELECT DISTINCT {0} FROM {1} WHERE {0} IS NOT NULL", columna, UserInfo.tablaProducto)
+        Dim filtro As String = FiltroProducto(posicion)
+        If filtro <> "" Then strSQL &= " AND " & filtro
+        Dim ds As DataSet = WebDs.MyReader(strSQL & " ORDER BY 1", True, "SERVICE_KEY_PLACEHOLDER", "Table")
+        lst.BeginUpdate()
+        lst.Items.Clear()
+        For Each r As DataRow In ds.Tables("Table").Rows
+            lst.Items.Add(r(0).ToString)
+        Next
+        lst.EndUpdate()
+    End Sub
+
+    ''' <summary>
+    ''' Fills the product lists from UserInfo.tablaProducto. firstFill True fills listName itself
+    ''' from the selections of the lists above it (lstList order). firstFill False means that the
+    ''' selection of listName changed: the next list is refilled, and so is every later list that
+    ''' already holds items, so that none keeps values the new selection excludes; later empty
+    ''' lists wait until their header is clicked.
+    ''' </summary>
+    Friend Sub RellenarListasProducto(listName As String, sender As Object, firstFill As Boolean)
+        Dim aLst As String() = Split(lstList, ",")
+        Dim posicion As Integer = Array.FindIndex(aLst, Function(n) String.Equals(Trim(n), Trim(listName), StringComparison.OrdinalIgnoreCase))
+        If posicion < 0 Then Exit Sub
+        mostrarTodas = MostrarTodasMarcado()
+        Try
+            Cursor.Current = Cursors.WaitCursor
+            If firstFill Then
+                LlenarListaProducto(posicion)
+            Else
+                For i As Integer = posicion + 1 To UBound(aLst)
+                    Dim lst As ListBoxControl = ListaProducto(aLst(i))
+                    If lst IsNot Nothing AndAlso (i = posicion + 1 OrElse lst.Items.Count > 0) Then LlenarListaProducto(i)
+                Next
+            End If
+        Catch ex As Exception
+            MsgBox("Error filling the lists: " & ex.Message, MsgBoxStyle.Critical, "360 Analyzer Tool")
+        Finally
+            Cursor.Current = Cursors.Default
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Reads the selections into VarProducto as quoted comma lists ('ES','GB'), "" where nothing
+    ''' is selected; the countries as codes, all the user's markets when none is selected, since the
+    ''' report SQL always filters PAIS IN (...). Var_Publi is kept: the below-the-line menu sets it.
+    ''' </summary>
+    Friend Sub ComprobarSelectores()
+        mostrarTodas = MostrarTodasMarcado()
+        With VarProducto
+            .Var_Pais = ListaSql(CodigosPais())
+            .Var_Segmento = ListaSql(ValoresSeleccionados(Dev_LstSegmento))
+            .Var_Promocion = ListaSql(ValoresSeleccionados(Dev_LstPromociones))
+            .Var_Marca = ListaSql(ValoresSeleccionados(Dev_LstMarca))
+            .Var_Modelo = ListaSql(ValoresSeleccionados(Dev_LstModelo))
+            .Var_BodyType = ListaSql(ValoresSeleccionados(Dev_LstBodyType))
+            .Var_Fuel = ListaSql(ValoresSeleccionados(Dev_LstFuel))
+            .Var_Puertas = ListaSql(ValoresSeleccionados(Dev_LstPuertas))
+            .Var_Traccion = ListaSql(ValoresSeleccionados(Dev_LstTraccion))
+            .Var_ModelYear = ListaSql(ValoresSeleccionados(Dev_LstModelYear))
+            .Var_Co2 = ListaSql(ValoresSeleccionados(Dev_LstCo2))
+            .Var_CC = ListaSql(ValoresSeleccionados(Dev_LstCC))
+            .Var_CV = ListaSql(ValoresSeleccionados(Dev_LstCV))
+            .Var_Cambio = ListaSql(ValoresSeleccionados(Dev_LstCambio))
+            .Var_Plazas = ListaSql(ValoresSeleccionados(Dev_LstPlazas))
+            .Var_Velocidades = ListaSql(ValoresSeleccionados(Dev_LstVelocidades))
+            .Var_Acabados = ListaSql(ValoresSeleccionados(Dev_LstAcabados))
+            .Var_Versiones = ListaSql(ValoresSeleccionados(Dev_LstVersion))
+            .Var_Targets = ListaSql(ValoresSeleccionados(Dev_LstTargets))
+            .Var_Channels = ListaSql(ValoresSeleccionados(Dev_LstChannels))
+            .ShowAll = mostrarTodas
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' Reads the time range into VarConsultas: from the first day of the from-month to the last
+    ''' day of the to-month, so that FECHA BETWEEN FechaDesdeFormat2 AND FechaHastaFormat2
+    ''' (yyyyMMdd) takes both months whole. Nothing changes while a year or month is unselected.
+    ''' </summary>
+    Friend Sub ComprobarFechas()
+        If Dev_LstAñoDesde.SelectedItem Is Nothing OrElse Dev_LstMesDesde.SelectedItem Is Nothing OrElse
+           Dev_LstAñoHasta.SelectedItem Is Nothing OrElse Dev_LstMesHasta.SelectedItem Is Nothing Then Exit Sub
+        With VarConsultas
+            .FechaDesdeFormat = New Date(CInt(Dev_LstAñoDesde.SelectedItem.ToString), CInt(NumeroDesdeMes(Dev_LstMesDesde.SelectedItem.ToString)), 1)
+            .FechaHastaFormat = New Date(CInt(Dev_LstAñoHasta.SelectedItem.ToString), CInt(NumeroDesdeMes(Dev_LstMesHasta.SelectedItem.ToString)), 1).AddMonths(1).AddDays(-1)
+            .FechaDesdeFormat2 = .FechaDesdeFormat.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)
+            .FechaHastaFormat2 = .FechaHastaFormat.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)
+        End With
+    End Sub
+
+#End Region
+
 End Class

@@ -284,6 +284,12 @@ Partial Public Class frmSeleccion
                         Case "List Price"
                             frmGridListPrice.ShowDialog()
                             frmGridListPrice.Dispose()
+                        Case "Version"
+                            ' A version of Dev_LstVersion_MouseUp's popup: the versions report, that version first.
+                            ComprobarSelectores()
+                            ComprobarFechas()
+                            Dim frmVersiones As New frmReport
+                            frmVersiones.MostrarVersiones(e.Link.Item.Tag.ToString, From v As Object In Dev_LstVersion.SelectedItems Select CStr(v))
                         Case "Consulta"
 
                             MostrarProgressBar("360 Analyzer Tool", "Downloading data...", 16, Me, 0, False)
@@ -379,6 +385,42 @@ Partial Public Class frmSeleccion
         listCC = WebDs.MyReader(Select2, True, "WEBDS_KEY_PLACEHOLDER", "Table")
 
         Return listCC
+    End Function
+
+    ''' <summary>
+    ''' The average promo benefit presentation of the basket in datosBaskets for the selected month:
+    ''' builds the basket's APB table, fills a copy of the dummy4 template (flag, texts, the differences
+    ''' to SEAT) and saves it under My Documents. False when it could not be made; a basket without
+    ''' data is only reported.
+    ''' </summary>
+    Private Function GenerarPPTX_AveragePromoBenefit() As Boolean
+        Dim myTable As String = NombreTablaMaestra("tmpAvgPromoBenefit")
+        Dim presentacion As Presentation = Nothing
+        Try
+            Cursor.Current = Cursors.WaitCursor
+            If GenerarTablaMaestra("Average Promo Benefit", myTable, myTable, "") = "" Then
+                AvisarUsuario(String.Format("There is no data for basket {2} of {0} {1} in the selected month", datosBaskets(1), datosBaskets(2), datosBaskets(3)), MsgBoxStyle.Exclamation)
+                Return True
+            End If
+            DevExpress.XtraSplashScreen.SplashScreenManager.Default.SetWaitFormDescription("Fill in presentation...")
+            GrabarPlantilla()
+            presentacion = New Presentation(String.Format("{0}\dummy4.pptx", My.Computer.FileSystem.SpecialDirectories.MyDocuments))
+            InsertarDatosBasket(presentacion, datosBaskets, VarConsultas.FechaHastaFormat.Month.ToString, VarConsultas.FechaHastaFormat.Year.ToString, myTable)
+            Dim fichero As String = Path.Combine(My.Computer.FileSystem.SpecialDirectories.MyDocuments, GenerarNombreFicheroExcel("Average Promo Benefit", datosBaskets))
+            presentacion.Save(fichero, Aspose.Slides.Export.SaveFormat.Pptx)
+            AvisarUsuario("The presentation has been saved in:" & vbCrLf & fichero, MsgBoxStyle.Information)
+            Return True
+        Catch ex As Exception
+            AvisarUsuario("The presentation could not be made:" & vbCrLf & ex.Message, MsgBoxStyle.Critical)
+            Return False
+        Finally
+            If presentacion IsNot Nothing Then presentacion.Dispose()
+            Try
+                BorrarTablaMaestra(myTable, myTable, "")
+            Catch
+            End Try
+            Cursor.Current = Cursors.Default
+        End Try
     End Function
 
     Private Sub GrabarPlantilla()
@@ -526,6 +568,17 @@ Partial Public Class frmSeleccion
 
         CType(slide.Shapes(18), AutoShape).TextFrame.Text = (texto)
 
+    End Sub
+
+    ''' <summary>
+    ''' Puts the country's flag in the top right corner of the first slide: the image resource
+    ''' flag_[country] where there is one, else the blank placeholder flag_blank.
+    ''' </summary>
+    Private Sub InsertarBandera(ByRef presentation As Presentation, ByVal country As String)
+        Dim bandera As Image = TryCast(My.Resources.ResourceManager.GetObject("flag_" & country), Image)
+        If bandera Is Nothing Then bandera = My.Resources.flag_blank
+        Dim imagen As IPPImage = presentation.Images.AddImage(bandera)
+        presentation.Slides(0).Shapes.AddPictureFrame(ShapeType.Rectangle, 870, 18, 66, 44, imagen)
     End Sub
 
 

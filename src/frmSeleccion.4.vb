@@ -1,8 +1,51 @@
 Imports DevExpress.Spreadsheet
+Imports DevExpress.XtraSplashScreen
 
 Partial Public Class frmSeleccion
     Inherits DevExpress.XtraEditors.XtraForm
 
+
+    ''' <summary>
+    ''' The promotional activity workbook of the chosen baskets (up to 12, 7 models each) over the 12
+    ''' months up to the selected month: builds the master tables and the brand order, fills a copy of
+    ''' the template (cover, baskets, APB by type of promotion, by month and quarter, by month) and
+    ''' saves it under My Documents.
+    ''' </summary>
+    Private Sub GenerarExcel_PromotionalActivity()
+        Dim myTablePromoBaskets As String = NombreTablaMaestra("tmpPromoActivity")
+        Dim myTableModelosBaskets As String = NombreTablaMaestra("tmpPromoActivityModels")
+        Dim myTableMarcaOrden As String = NombreTablaMaestra("tmpPromoActivityOrder")
+        Dim workbook As IWorkbook = New Workbook
+        Try
+            Cursor.Current = Cursors.WaitCursor
+            If GenerarTablaMaestra("Promotional Activity", myTablePromoBaskets, myTableModelosBaskets, myTableMarcaOrden) = "" Then
+                AvisarUsuario("There is no data for the basket in the selected period", MsgBoxStyle.Exclamation)
+                Exit Sub
+            End If
+            workbook.LoadDocument(My.Resources.PromotionalActivity_template, DevExpress.Spreadsheet.DocumentFormat.Xlsx)
+            SplashScreenManager.Default.SetWaitFormDescription("Fill in Cover and Baskets...")
+            Dim dataBaskets(,) As String = InsertarFechas_Baskets(workbook, myTablePromoBaskets, myTableModelosBaskets)
+            SplashScreenManager.Default.SetWaitFormDescription("Fill in type of promotion...")
+            InsertarTypeOfPromotion(workbook, dataBaskets, myTablePromoBaskets, myTableModelosBaskets)
+            SplashScreenManager.Default.SetWaitFormDescription("Fill in months and quarters...")
+            InsertarMesQuarter(workbook, dataBaskets, myTablePromoBaskets, myTableModelosBaskets)
+            SplashScreenManager.Default.SetWaitFormDescription("Fill in monthly data...")
+            InsertarDatosMes(workbook, dataBaskets, myTablePromoBaskets, myTableModelosBaskets)
+            SplashScreenManager.Default.SetWaitFormDescription("Saving report...")
+            Dim fichero As String = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.MyDocuments, GenerarNombreFicheroExcel("Promotional Activity", datosBaskets))
+            workbook.SaveDocument(fichero, DevExpress.Spreadsheet.DocumentFormat.Xlsx)
+            AvisarUsuario("The report has been saved in:" & vbCrLf & fichero, MsgBoxStyle.Information)
+        Catch ex As Exception
+            AvisarUsuario("The report could not be made:" & vbCrLf & ex.Message, MsgBoxStyle.Critical)
+        Finally
+            workbook.Dispose()
+            Try
+                BorrarTablaMaestra(myTablePromoBaskets, myTableModelosBaskets, myTableMarcaOrden)
+            Catch
+            End Try
+            Cursor.Current = Cursors.Default
+        End Try
+    End Sub
 
     Private Sub InsertarTypeOfPromotion(ByRef workbook As DevExpress.Spreadsheet.IWorkbook, dataBaskets(,) As String, myTablePromoBaskets As String, myTableModelosBaskets As String)
         Try
@@ -258,6 +301,47 @@ Partial Public Class frmSeleccion
         Catch ex As Exception
             Throw ex
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The period parts of the promotional activity queries, from the data-until date fechaHasta
+    ''' (yyyyMMdd); the master table holds the 12 months up to that month. "type of promotion":
+    ''' strings(0) opens the inner select with SEGMENTO and the period (that month or the month before,
+    ''' as yyyy-MM), strings(1) gives each type's benefit per car, strings(2) keeps those two months.
+    ''' "mes y quarter para tabla" (that month, then the calendar quarters of the 12 months) and "datos
+    ''' mes" (the 12 months): strings(1) gives the inner rows' month, cars and Total APB per car,
+    ''' strings(0) one column per period (the Total APB per car weighted by cars); for "datos mes"
+    ''' strings(2) is the comma list of the months' names over those columns.
+    ''' </summary>
+    Private Sub ContruirStringsFechas(ByVal tipo As String, ByVal fechaHasta As String, ByVal strings() As String)
+        Dim inv As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
+        Dim hasta As Date = Date.ParseExact(fechaHasta, "yyyyMMdd", inv)
+        hasta = New Date(hasta.Year, hasta.Month, 1)
+        Dim f = Function(d As Date) "'" & d.ToString("yyyyMMdd", inv) & "'"
+        If tipo = "type of promotion" Then
+            strings(0) = String.Format("select SEGMENTO,case when fecha>={0} then '{1}' else '{2}' end as period,", f(hasta), hasta.ToString("yyyy-MM", inv), hasta.AddMonths(-1).ToString("yyyy-MM", inv))
+            strings(1) = String.Join(",", From c In {"CASH", "TRADE_IN", "G_FINAN", "PRODUCT", "SERVICE", "DEALER", "Total APB"} Select String.Format("sum([{0}])/nullif(sum(mat),0) as [{0}]", c))
+            strings(2) = " and fecha>=" & f(hasta.AddMonths(-1))
+            Exit Sub
+        End If
+        ' Each period: its first month, the month after it ends, its column name.
+        Dim periodos As New List(Of Tuple(Of Date, Date, String))
+        If tipo = "datos mes" Then
+            For i As Integer = -11 To 0
+                periodos.Add(Tuple.Create(hasta.AddMonths(i), hasta.AddMonths(i + 1), hasta.AddMonths(i).ToString("yyyy-MM", inv)))
+            Next
+            strings(2) = String.Join(",", From p In periodos Select MesDesdeNumero(p.Item1.Month) & " " & p.Item1.Year)
+        Else
+            periodos.Add(Tuple.Create(hasta, hasta.AddMonths(1), hasta.ToString("yyyy-MM", inv)))
+            Dim q As Date = hasta.AddMonths(-11)
+            q = New Date(q.Year, ((q.Month - 1) \ 3) * 3 + 1, 1)
+            Do While q <= hasta
+                periodos.Add(Tuple.Create(q, q.AddMonths(3), q.Year & " Q" & ((q.Month - 1) \ 3 + 1)))
+                q = q.AddMonths(3)
+            Loop
+        End If
+        strings(1) = "fecha,sum(mat) as mat,sum([Total APB])/nullif(sum(mat),0) as apb"
+        strings(0) = String.Join(",", From p In periodos Select String.Format("cast(sum(case when fecha>={0} and fecha<{1} then apb*mat end)/nullif(sum(case when fecha>={0} and fecha<{1} then mat end),0) as int) as [{2}]", f(p.Item1), f(p.Item2), p.Item3))
     End Sub
 
     Private Function InsertarFechas_Baskets(ByRef workbook As IWorkbook, myTablePromoBaskets As String, myTableModelosBaskets As String) As String(,)

@@ -1,4 +1,5 @@
 Imports DevExpress.Spreadsheet
+Imports DevExpress.XtraSplashScreen
 
 Partial Public Class frmSeleccion
     Inherits DevExpress.XtraEditors.XtraForm
@@ -71,6 +72,57 @@ Partial Public Class frmSeleccion
 
     End Function
 
+
+    ''' <summary>
+    ''' The price position workbook of the chosen baskets over the selected months: builds the master
+    ''' tables (the basket's versions with price, benefits, price and HP ranges; the top 8 models), fills
+    ''' a copy of the template (cover, charts #1 to #6, HP and trim volumes) and saves it under My
+    ''' Documents. Without price ranges ConstruirSqlExcel_PricePisition has told the user already.
+    ''' </summary>
+    Private Sub GenerarExcel_PricePosition()
+        Dim myTable As String = NombreTablaMaestra("tmpPricePosition")
+        Dim myTableTop8models As String = NombreTablaMaestra("tmpPricePositionTop8")
+        Dim workbook As IWorkbook = New Workbook
+        Try
+            Cursor.Current = Cursors.WaitCursor
+            If GenerarTablaMaestra("Report", myTable, myTableTop8models, "") = "" Then
+                If SplashScreenManager.IsSplashFormVisible Then AvisarUsuario("There is no data for the basket in the selected period", MsgBoxStyle.Exclamation)
+                Exit Sub
+            End If
+            workbook.LoadDocument(My.Resources.PricePosition_template, DevExpress.Spreadsheet.DocumentFormat.Xlsx)
+            SplashScreenManager.Default.SetWaitFormDescription("Fill in Cover...")
+            InsertarFechas_Modelos(workbook, myTableTop8models)
+            SplashScreenManager.Default.SetWaitFormDescription("Fill in chart #1...")
+            GenerarChart1(workbook, myTable, myTableTop8models)
+            SplashScreenManager.Default.SetWaitFormDescription("Fill in chart #2...")
+            GenerarChart2(workbook, myTable, myTableTop8models)
+            SplashScreenManager.Default.SetWaitFormDescription("Fill in chart #3...")
+            GenerarChart3(workbook, myTable, myTableTop8models)
+            SplashScreenManager.Default.SetWaitFormDescription("Fill in chart #4...")
+            GenerarChart4(workbook, myTable, myTableTop8models)
+            SplashScreenManager.Default.SetWaitFormDescription("Fill in chart #5...")
+            GenerarChart5(workbook, myTable, myTableTop8models)
+            SplashScreenManager.Default.SetWaitFormDescription("Fill in chart #6...")
+            GenerarChart6(workbook, myTable, myTableTop8models)
+            SplashScreenManager.Default.SetWaitFormDescription("Fill in HP distr volumes...")
+            GenerarHPdistrvolumes(workbook, myTable, myTableTop8models)
+            SplashScreenManager.Default.SetWaitFormDescription("Fill in Trim distr volumes...")
+            GenerarTrimdistrvolumes(workbook, myTable, myTableTop8models)
+            SplashScreenManager.Default.SetWaitFormDescription("Saving report...")
+            Dim fichero As String = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.MyDocuments, GenerarNombreFicheroExcel("Report", datosBaskets))
+            workbook.SaveDocument(fichero, DevExpress.Spreadsheet.DocumentFormat.Xlsx)
+            AvisarUsuario("The report has been saved in:" & vbCrLf & fichero, MsgBoxStyle.Information)
+        Catch ex As Exception
+            AvisarUsuario("The report could not be made:" & vbCrLf & ex.Message, MsgBoxStyle.Critical)
+        Finally
+            workbook.Dispose()
+            Try
+                BorrarTablaMaestra(myTable, myTableTop8models, "")
+            Catch
+            End Try
+            Cursor.Current = Cursors.Default
+        End Try
+    End Sub
 
     ''' <summary>
     ''' Incluye los modelos TOP8, las fechas de proceso y fechas de generación de los datos

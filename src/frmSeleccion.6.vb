@@ -269,6 +269,18 @@ Partial Public Class frmSeleccion
         End Try
     End Function
 
+    ''' <summary>The name of a master table of this user: nombre_IdUser (letters, digits and _ only).</summary>
+    Private Function NombreTablaMaestra(ByVal nombre As String) As String
+        Return nombre & "_" & System.Text.RegularExpressions.Regex.Replace(CStr(UserInfo.IdUser), "\W", "")
+    End Function
+
+    ''' <summary>Closes the wait form of the basket outputs and tells the user texto.</summary>
+    Private Sub AvisarUsuario(ByVal texto As String, ByVal estilo As MsgBoxStyle)
+        SplashScreenManager.CloseForm(False)
+        Cursor.Current = Cursors.Default
+        MsgBox(texto, estilo, "360 Analyzer Tool")
+    End Sub
+
     Private Function ConstruirTablaOrden_Baskets(TIPO As String, mytableMarcaOrden As String) As String
         Dim sql1 As New System.Text.StringBuilder
         Dim sql As New System.Text.StringBuilder

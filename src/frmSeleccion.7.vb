@@ -390,6 +390,29 @@ isoil:
 
     End Function
 
+    ''' <summary>
+    ''' The APB table of the basket for the selected month (the month of FechaHastaFormat): one row per
+    ''' brand of #tempOrden with Brand, ORDEN and [APB (€)], the benefit per car of all promotion types
+    ''' weighted by the registrations of the basket's versions (#baskets), and the basket's own row,
+    ''' Brand ''. Brands without registrations have no row.
+    ''' </summary>
+    Private Function ConstruirSqlPPTX_AveragePromoBenefit(ByVal table As String) As String
+        ComprobarFechas()
+        Dim tipos() As String = {"AFSAL", "BONUS", "DEMO", "DSC", "EXTRA", "FINAN", "GOVMT", "INS", "LEAS", "OFFER", "PRICE", "RGALL", "SCRAP", "STOCK", "TEST", "TRADN"}
+        Dim Sql As String = String.Format(" IF OBJECT_ID('{0}', 'U') IS NOT NULL DROP TABLE {0}", table)
+        ' One row per version and month: its registrations and the sum of its promotions' amounts.
+        Sql &= " SELECT M.MARCA, AVG(M.MAT) AS MAT, " & String.Join(" + ", From t In tipos Select "isnull(SUM(M." & t & "),0)") & " AS APB INTO #apb"
+        Sql &= String.Format(" FROM {0} M WHERE M.PAIS='{1}' AND M.ID IN (SELECT ID FROM #baskets)", UserInfo.tablaPromociones, Replace(datosBaskets(0), "'", "''"))
+        Sql &= String.Format(" AND M.FECHA BETWEEN '{0}' AND '{1}'", VarConsultas.FechaHastaFormat.ToString("yyyyMM01", Globalization.CultureInfo.InvariantCulture), VarConsultas.FechaHastaFormat2)
+        If UserInfo.acessOnlyAboveTheLine Then Sql &= " AND M.PUBLI=1"
+        Sql &= " GROUP BY M.ID, M.FECHA, M.MARCA"
+        Sql &= " SELECT a.MARCA AS Brand, o.ORDEN, SUM(a.APB*a.MAT) / SUM(a.MAT) AS [APB (€)] INTO " & table
+        Sql &= " FROM #apb a, #tempOrden o WHERE o.MARCA = a.MARCA GROUP BY a.MARCA, o.ORDEN HAVING SUM(a.MAT) > 0"
+        Sql &= " INSERT INTO " & table & " SELECT '', 0, SUM(a.APB*a.MAT) / SUM(a.MAT)"
+        Sql &= " FROM #apb a, #tempOrden o WHERE o.MARCA = a.MARCA HAVING SUM(a.MAT) > 0"
+        Return Sql
+    End Function
+
     Private Function InsertarDatosBaskets(ByVal datos As String) As String()
         Dim retvetData(3) As String
         Dim myArray() As String = Split(datos, "***")

@@ -347,4 +347,65 @@ Partial Public Class frmSeleccion
         cargarBasketsPais()
 
     End Sub
+
+    ' The dimensions and measures of the cube designer, spelled as the is_ checks of
+    ' GenerarCubosDev and the SQL builders look for them.
+    Private Shared ReadOnly dimensionesCubo() As String = {"Year + Month", "Country", "Segment", "Brand", "Model",
+        "Mod. Market Name", "Model year", "Body Type", "Seats", "Fuel", "Co2", "Wheel drive", "Transmission", "CV", "CC",
+        "Doors", "Speeds", "Trim", "Version", "Advertised", "CC ranges", "CV ranges", "Co2 ranges", "Price ranges"}
+    Private Shared ReadOnly medidasCubo() As String = {"Regist.", "Total APB", "Total APB%", "Effort", "Total Brand",
+        "Total Dealer", "Total Taxes", "APB TAX excl", "Other.Contrib", "Promotions Tax excl",
+        "CASH", "TRADE_IN", "G_FINAN", "PRODUCT", "SERVICE", "DEALER", "OTHER",
+        "MARFIX", "MARFIX_B", "MARFIX_D", "MARFIX_T", "MARVAR", "MARVAR_B", "MARVAR_D", "MARVAR_T",
+        "MSDSC", "MSDSC%", "MSDSC Price", "MSDSC_B", "MSDSC_D", "MSDSC_T",
+        "MSBEST", "MSBEST%", "MSBEST Price", "MSBEST_B", "MSBEST_D", "MSBEST_T"}
+
+    ''' <summary>
+    ''' Fills the cube designer IC. With soloPromociones False it starts again from the full lists
+    ''' of dimensions and measures. With True it only adds the measures of the promotion types,
+    ''' after IC.LimpiarPanelMedidasPromo(False) took the old ones out. The types are those selected
+    ''' in Dev_LstPromociones, or all of varPromos when none is (the header click unselects them
+    ''' all); each gives the measures TYPE, TYPE_B, TYPE_D and TYPE_T.
+    ''' </summary>
+    Public Sub CargarInicioCubo(soloPromociones As Boolean)
+        If Not soloPromociones Then
+            IC.Vaciar()
+            For Each nombre As String In dimensionesCubo
+                IC.AñadirDimension(nombre)
+            Next
+            ' The promotions are grouped by channel only for users with access to the channels.
+            If UserInfo.accessCanales Then IC.AñadirDimension("Channel")
+            For Each nombre As String In medidasCubo
+                IC.AñadirMedida(nombre)
+            Next
+        End If
+        Dim seleccion As New List(Of String)
+        For Each item As Object In Dev_LstPromociones.SelectedItems
+            seleccion.Add(item.ToString)
+        Next
+        For Each tipo As String In varPromos.Replace("'", "").Split(","c)
+            If tipo <> "" AndAlso (seleccion.Count = 0 OrElse seleccion.Contains(tipo)) Then
+                For Each sufijo As String In {"", "_B", "_D", "_T"}
+                    IC.AñadirMedida(tipo & sufijo, True)
+                Next
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Reads the four panels of IC into VarCubo as quoted comma lists in panel order, for example
+    ''' "'Year + Month','Country'", and "" for an empty panel.
+    ''' </summary>
+    Public Sub ComprobarCubo()
+        VarCubo.VarCuboV = ListaCubo(InicioCubo.Panel.CuboVertical)
+        VarCubo.VarCuboH = ListaCubo(InicioCubo.Panel.CuboHorizontal)
+        VarCubo.VarCuboF = ListaCubo(InicioCubo.Panel.CuboFiltros)
+        VarCubo.VarCuboM = ListaCubo(InicioCubo.Panel.CuboMedidas)
+    End Sub
+
+    Private Function ListaCubo(cubo As InicioCubo.Panel) As String
+        Dim nombres() As String = IC.Elementos(cubo)
+        If nombres.Length = 0 Then Return ""
+        Return "'" & String.Join("','", nombres) & "'"
+    End Function
 End Class

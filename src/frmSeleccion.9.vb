@@ -320,4 +320,117 @@ Partial Public Class frmSeleccion
         cargarBasketsPais()
     End Sub
 
+    ''' <summary>
+    ''' Refills the brand list from the selections above it and selects those of marcas that it
+    ''' holds; the lists below are then refilled and deselected, as a click on the list does.
+    ''' </summary>
+    Private Sub SeleccionarMarcas(marcas As IEnumerable(Of String), sender As Object)
+        RellenarListasProducto("Dev_LstMarca", sender, True)
+        cargando = True
+        DesmarcarLista(Dev_LstMarca)
+        For Each marca As String In marcas
+            Dim indice As Integer = Dev_LstMarca.FindStringExact(Trim(marca))
+            If indice >= 0 Then Dev_LstMarca.SetSelected(indice, True)
+        Next
+        cargando = False
+        RellenarListasProducto("Dev_LstMarca", sender, False)
+        DesmarcarListasDesdeMarca(False)
+    End Sub
+
+    ''' <summary>Selects the favourite brands (conf_paisMarcasfavoritas) of the selected countries.</summary>
+    Private Sub btnMarcasFavoritas_Click(sender As Object, e As EventArgs) Handles btnMarcasFavoritas.Click
+        If Dev_LstPais.SelectedItems.Count = 0 Then
+            MsgBox("You must select a country", MsgBoxStyle.Exclamation, "360 Analyzer Tool")
+            Exit Sub
+        End If
+        Dim ds As DataSet = WebDs.MyReader("SELECT marcas FROM promosim_zaltemex.dbo.conf_paisMarcasfavoritas WHERE cod_pais IN (" & ListaSql(CodigosPais()) & ")", True, "SERVICE_KEY_PLACEHOLDER", "Table")
+        Dim marcas As New List(Of String)
+        For Each fila As DataRow In ds.Tables("Table").Rows
+            For Each marca As String In Split(fila("marcas").ToString.Replace("""", ""), ",")
+                If Trim(marca) <> "" AndAlso Not ExisteString(Trim(marca), marcas) Then marcas.Add(Trim(marca))
+            Next
+        Next
+        SeleccionarMarcas(marcas, sender)
+    End Sub
+
+    ' The brand presets of the main menu.
+    Private Sub BtnFord_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BtnFord.ItemClick
+        SeleccionarMarcas({"FORD"}, sender)
+    End Sub
+
+    Private Sub BtnAudi_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BtnAudi.ItemClick
+        SeleccionarMarcas({"AUDI"}, sender)
+    End Sub
+
+    Private Sub btnFordBMW_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles btnFordBMW.ItemClick
+        SeleccionarMarcas({"FORD", "BMW"}, sender)
+    End Sub
+
+    ''' <summary>Opens the CMT ads monitor (frmPublicidad) on the first selected country.</summary>
+    Private Sub BtnCmt_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BtnCmt.ItemClick
+        If Dev_LstPais.SelectedItems.Count = 0 Then
+            MsgBox("You must select a country", MsgBoxStyle.Exclamation, "360 Analyzer Tool")
+            Exit Sub
+        End If
+        Dim frm As New frmPublicidad With {.pais = GetCodigoPais(Dev_LstPais.SelectedItems(0).ToString), .id_Promocion = ""}
+        frm.Show()
+    End Sub
+
+    ''' <summary>
+    ''' Clears every selection, the options and the cube layout back to the start state:
+    ''' InicializarVentana refills the lists and empties the cube designer, and "Choose" makes
+    ''' CargarBelowLine put back the below-the-line default with its tag and colour.
+    ''' </summary>
+    Private Sub BarBtnLimpiar_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarBtnLimpiar.ItemClick
+        Cursor.Current = Cursors.WaitCursor
+        Try
+            For Each lst As DevExpress.XtraEditors.ListBoxControl In {Dev_LstPais, Dev_LstSegmento, Dev_LstMarca, Dev_LstPromociones, Dev_LstTargets, Dev_LstChannels, Dev_LstAñoDesde, Dev_LstMesDesde, Dev_LstAñoHasta, Dev_LstMesHasta}
+                DeseleccionarCombo(lst)
+            Next
+            BarChkMostrarTodas.EditValue = False
+            If chkPounds.Checked Then chkPounds.Checked = False
+            BarBelow.Caption = "Choose"
+            is_selected_MSDSC = False
+            VarConsultas = New TVarConsultas
+            ' Read back first: cargarMarcas, run by InicializarVentana, filters by VarProducto.Var_Segmento.
+            ComprobarSelectores()
+            InicializarVentana()
+            ComprobarCubo()
+        Finally
+            Cursor.Current = Cursors.Default
+        End Try
+    End Sub
+
+    Private Sub chkPPTX_AveragePromoBenef_CheckedChanged(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles chkPPTX_AveragePromoBenef.CheckedChanged
+        btnPPTX_AveragePromoBenef.Enabled = chkPPTX_AveragePromoBenef.Checked
+        btnBaskets.Enabled = Not chkPPTX_AveragePromoBenef.Checked
+        If chkPPTX_AveragePromoBenef.Checked Then
+            chkBaskets.Checked = Not chkPPTX_AveragePromoBenef.Checked
+            btnBaskets.Enabled = Not chkPPTX_AveragePromoBenef.Checked
+            chkExcel_PricePos.Checked = Not chkPPTX_AveragePromoBenef.Checked
+            btnExcel_PricePos.Enabled = Not chkPPTX_AveragePromoBenef.Checked
+            chkExcel_PromoActiv.Checked = Not chkPPTX_AveragePromoBenef.Checked
+            btnExcel_PromoActiv.Enabled = Not chkPPTX_AveragePromoBenef.Checked
+        End If
+        If Not chkPPTX_AveragePromoBenef.Checked Then
+            btnBaskets.Enabled = chkBaskets.Checked
+            btnExcel_PricePos.Enabled = chkExcel_PricePos.Checked
+            btnExcel_PromoActiv.Enabled = chkExcel_PromoActiv.Checked
+        End If
+        btnGenerarNew.Enabled = Not btnPPTX_AveragePromoBenef.Enabled
+        BtnGenerar.Enabled = Not btnPPTX_AveragePromoBenef.Enabled
+        BarMenuConsultas.Enabled = Not btnPPTX_AveragePromoBenef.Enabled
+
+        For Each c In Dev_Tab.TabPages(0).Controls
+            c.enabled = Not btnPPTX_AveragePromoBenef.Enabled
+        Next
+        IC.Enabled = Not btnPPTX_AveragePromoBenef.Enabled
+
+        chkPounds.Enabled = Not btnPPTX_AveragePromoBenef.Enabled
+        BarBtnLimpiar.Enabled = Not btnPPTX_AveragePromoBenef.Enabled
+
+        isBasketConsulta = chkBaskets.Checked
+        isBasketExcel = chkPPTX_AveragePromoBenef.Checked
+    End Sub
+
 End Class

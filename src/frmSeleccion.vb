@@ -218,4 +218,69 @@ Partial Public Class frmSeleccion
         End Try
     End Sub
 
+    Private Sub frmSeleccion_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        CargarUsuario(My.Settings.Usuario)
+        InicializarVentana()
+        BarUser.Caption = "User: " & UserInfo.IdUser
+        BarVersion.Caption = "Ver. " & Application.ProductVersion
+        BarDataUntil.Caption = "Data until: " & MesDesdeNumero(fFin.Month) & " " & fFin.Year
+    End Sub
+
+    ''' <summary>
+    ''' Puts the window back in its start state: every list refilled from the database with
+    ''' nothing selected, the product headers collapsed and the cube designer emptied.
+    ''' </summary>
+    Friend Sub InicializarVentana()
+        cargando = True
+        For Each lst As ListBoxControl In {Dev_LstModelo, Dev_LstBodyType, Dev_LstFuel, Dev_LstPuertas, Dev_LstTraccion, Dev_LstModelYear, Dev_LstCo2, Dev_LstCC, Dev_LstCV, Dev_LstCambio, Dev_LstPlazas, Dev_LstVelocidades, Dev_LstAcabados, Dev_LstVersion, Dev_LstMesDesde, Dev_LstMesHasta}
+            lst.Items.Clear()
+        Next
+        SituarListas()
+        cargarPromociones()
+        cargarSegmentos()
+        cargarTargets()
+        cargarChannels()
+        cargarMarcas()
+        cargarPaises(chkPounds.Checked)
+        CargarBelowLine()
+        cargarAños()
+        CargarInicioCubo(False)
+        cargando = False
+    End Sub
+
+    ''' <summary>
+    ''' Reads the first and last month of the promotions data into fInicio and fFin and lists
+    ''' their years in both year lists.
+    ''' </summary>
+    Private Sub cargarAños()
+        Dim ds As DataSet = WebDs.MyReader("SELECT MIN(FECHA) AS fInicio, MAX(FECHA) AS fFin FROM " & UserInfo.tablaPromociones, True, "SERVICE_KEY_PLACEHOLDER", "Table")
+        fInicio = CDate(ds.Tables("Table").Rows(0)("fInicio"))
+        fFin = CDate(ds.Tables("Table").Rows(0)("fFin"))
+        UserInfo.Euro5_FechaHastaAvailable = fFin.ToString("yyyyMM")
+        For Each lst As ListBoxControl In {Dev_LstAñoDesde, Dev_LstAñoHasta}
+            lst.Items.Clear()
+            For año As Integer = fInicio.Year To fFin.Year
+                lst.Items.Add(año.ToString)
+            Next
+            lst.SetSelected(0, False)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Lists the user's markets; with pounds only those whose prices are in pounds (GB).
+    ''' </summary>
+    Private Sub cargarPaises(enLibras As Boolean)
+        Dim strSQL As String = "SELECT Mercados FROM dbo.usrMercados WHERE IdUser='" & Replace(UserInfo.IdUser, "'", "''") & "'"
+        If enLibras Then strSQL &= " AND Mercados='GB'"
+        Dim ds As DataSet = WebDs.MyReader(strSQL & " ORDER BY 1", True, "SERVICE_KEY_PLACEHOLDER", "Table")
+        With Dev_LstPais
+            .Items.Clear()
+            For I As Integer = 0 To ds.Tables("Table").Rows.Count - 1
+                .Items.Add(ds.Tables("Table").Rows(I).Item(0).ToString)
+            Next
+            .SetSelected(0, False)
+        End With
+        VaciarListas("Dev_LstPais")
+    End Sub
+
 End Class

@@ -1,0 +1,67 @@
+' Stands in for DevExpress.XtraTab (DevExpress.XtraEditors assembly): a tab control and its pages over
+' TabControl/TabPage, with SelectedTabPage and the SelectedPageChanged event.
+Namespace DevExpress.XtraTab
+
+    Public Class TabPageChangedEventArgs
+        Inherits EventArgs
+
+        Public Sub New(prevPage As XtraTabPage, page As XtraTabPage)
+            Me.PrevPage = prevPage
+            Me.Page = page
+        End Sub
+
+        Public ReadOnly Property PrevPage As XtraTabPage
+        Public ReadOnly Property Page As XtraTabPage
+    End Class
+
+    Public Delegate Sub TabPageChangedEventHandler(sender As Object, e As TabPageChangedEventArgs)
+
+    Public Class XtraTabPage
+        Inherits TabPage
+    End Class
+
+    Public Class XtraTabControl
+        Inherits TabControl
+        Implements ISupportInitialize
+
+        Private shownPage As XtraTabPage
+        Public Event SelectedPageChanged As TabPageChangedEventHandler
+
+        Public Property SelectedTabPage As XtraTabPage
+            Get
+                Return TryCast(SelectedTab, XtraTabPage)
+            End Get
+            Set(value As XtraTabPage)
+                SelectedTab = value
+                CheckPageChanged()
+            End Set
+        End Property
+
+        ''' <summary>Raises SelectedPageChanged when the selected page differs from the one last reported.</summary>
+        Private Sub CheckPageChanged()
+            Dim page = SelectedTabPage
+            If page IsNot shownPage Then
+                Dim prev = shownPage
+                shownPage = page
+                RaiseEvent SelectedPageChanged(Me, New TabPageChangedEventArgs(prev, page))
+            End If
+        End Sub
+
+        Protected Overrides Sub OnSelectedIndexChanged(e As EventArgs)
+            MyBase.OnSelectedIndexChanged(e)
+            CheckPageChanged()
+        End Sub
+
+        Protected Overrides Sub OnControlRemoved(e As ControlEventArgs)
+            MyBase.OnControlRemoved(e)
+            CheckPageChanged()
+        End Sub
+
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        End Sub
+    End Class
+
+End Namespace

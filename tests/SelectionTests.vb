@@ -1,0 +1,72 @@
+Imports AnalyzingPromotions
+
+Public Class SelectionTests
+
+    <Fact>
+    Public Sub CascadeNarrowsTheModelsToTheBrandInTheCountries()
+        Dim f = Ventana()
+        Pulsar(f, "Clear")
+        Elegir(f.Dev_LstPais, "ES", "GB")
+        Elegir(f.Dev_LstSegmento, "C-SEG")
+        Assert.Equal(Consulta("SELECT DISTINCT marca FROM vista_producto_seg_id WHERE pais IN ('ES','GB') AND segmento='C-SEG' ORDER BY 1"), Elementos(f.Dev_LstMarca))
+        Elegir(f.Dev_LstMarca, "SEAT")
+        Assert.Equal(Consulta("SELECT DISTINCT modelo FROM vista_producto_seg_id WHERE pais IN ('ES','GB') AND segmento='C-SEG' AND marca='SEAT' ORDER BY 1"), Elementos(f.Dev_LstModelo))
+        f.ComprobarSelectores()
+        Assert.Equal("'ES','GB'", VarProducto.Var_Pais)
+        Assert.Equal("'SEAT'", VarProducto.Var_Marca)
+        Assert.Equal("", VarProducto.Var_Modelo)
+    End Sub
+
+    <Fact>
+    Public Sub TimeRangeIsReadBackAsWholeMonths()
+        Dim f = Ventana()
+        Elegir(f.Dev_LstAñoDesde, "2025")
+        Elegir(f.Dev_LstMesDesde, GetMesName(11))
+        Elegir(f.Dev_LstAñoHasta, "2026")
+        Elegir(f.Dev_LstMesHasta, GetMesName(2))
+        f.ComprobarFechas()
+        Assert.Equal(New Date(2025, 11, 1), VarConsultas.FechaDesdeFormat)
+        Assert.Equal("20251101", VarConsultas.FechaDesdeFormat2)
+        Assert.Equal("20260228", VarConsultas.FechaHastaFormat2)
+        Assert.Equal("02", NumeroDesdeMes(GetMesName(2)))
+    End Sub
+
+    <Fact>
+    Public Sub ClearPutsTheWindowBackInItsStartState()
+        Dim f = Ventana()
+        Elegir(f.Dev_LstPais, "FR")
+        Elegir(f.Dev_LstPromociones, "DSC")
+        f.IC.MoverDimension("Country", InicioCubo.Panel.CuboVertical)
+        Pulsar(f, "Clear")
+        Assert.Empty(Seleccion(f.Dev_LstPais))
+        Assert.Empty(Seleccion(f.Dev_LstPromociones))
+        Assert.Empty(f.Dev_LstModelo.Items)
+        f.ComprobarCubo()
+        Assert.Equal("", VarCubo.VarCuboV)
+    End Sub
+
+    <Fact>
+    Public Sub FavouritesSelectTheFavouriteBrandsOfTheCountries()
+        Dim f = Ventana()
+        Pulsar(f, "Clear")
+        Elegir(f.Dev_LstPais, "FR")
+        Clic(f.btnMarcasFavoritas)
+        Dim favoritas = Consulta("SELECT marcas FROM conf_paismarcasfavoritas WHERE cod_pais='FR'")(0).Replace("""", "").Split(","c)
+        Assert.Equal(favoritas.Where(Function(m) Elementos(f.Dev_LstMarca).Contains(m)).OrderBy(Function(m) m), Seleccion(f.Dev_LstMarca).OrderBy(Function(m) m))
+        Assert.NotEmpty(Seleccion(f.Dev_LstMarca))
+    End Sub
+
+    <Fact>
+    Public Sub HeaderFillsOnceThenResetsAndAcceptsEitherSpellingOfBodyType()
+        Dim f = Ventana()
+        Pulsar(f, "Clear")
+        Elegir(f.Dev_LstPais, "ES")
+        Clic(f.grpBodytype)
+        Assert.Equal(Consulta("SELECT DISTINCT bodytype FROM vista_producto_seg_id WHERE pais='ES' ORDER BY 1"), Elementos(f.Dev_LstBodyType))
+        Elegir(f.Dev_LstBodyType, Elementos(f.Dev_LstBodyType)(0))
+        Clic(f.grpBodytype)
+        Assert.Empty(Seleccion(f.Dev_LstBodyType))
+        Assert.NotEmpty(f.Dev_LstBodyType.Items)
+    End Sub
+
+End Class
