@@ -73,4 +73,28 @@ Module Programa
         Return lst.SelectedItems.Cast(Of Object).Select(Function(x) x.ToString).ToList()
     End Function
 
+    ''' <summary>
+    ''' Runs a step that may show message boxes, answers each with respuesta as a user would and
+    ''' returns their texts.
+    ''' </summary>
+    Function Mensajes(paso As Action, Optional respuesta As DialogResult = DialogResult.OK) As List(Of String)
+        Dim textos As New List(Of String)
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each m In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
+                                   textos.Add(m.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(m).ToString)
+                                   m.DialogResult = respuesta
+                                   m.Close()
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            paso()
+            Application.DoEvents()
+        Finally
+            t.Stop()
+        End Try
+        Return textos
+    End Function
+
 End Module
