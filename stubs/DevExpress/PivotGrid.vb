@@ -994,6 +994,14 @@ Namespace DevExpress.XtraPivotGrid
             End Select
         End Function
 
+        ''' <summary>The summary that a cell over these rows shows: a custom one through CustomSummary.</summary>
+        Private Function SummaryOf(rows As List(Of DataRow), f As PivotGridField) As Object
+            If f.SummaryType <> PivotSummaryType.Custom Then Return Summarize(rows, f, f.SummaryType)
+            Dim e As New PivotGridCustomSummaryEventArgs(Me, f, rows, New PItem, New PItem)
+            RaiseEvent CustomSummary(Me, e)
+            Return e.CustomValue
+        End Function
+
         ''' <summary>A data source row with the values and path keys of its row fields, then its column fields.</summary>
         Private Class SrcRow
             Public Row As DataRow, V As Object(), K As String()
@@ -1075,9 +1083,9 @@ Namespace DevExpress.XtraPivotGrid
             If sf IsNot Nothing Then
                 Dim conds = f.SortBySummaryInfo.Conditions.Where(Function(c) c.Field IsNot Nothing).Select(Function(c) Tuple.Create(c.Field, KeyOf(c.Value))).ToList()
                 Dim sums = keys.ToDictionary(Function(k) k, Function(k)
-                                                              Dim d As Double, st = If(sf.SummaryType = PivotSummaryType.Custom, PivotSummaryType.Sum, sf.SummaryType)
+                                                              Dim d As Double
                                                               Dim rs = groups(k).Select(Function(x) x.Row).Where(Function(r) conds.All(Function(c) KeyOf(c.Item1.ValueOf(r)) = c.Item2)).ToList()
-                                                              Return If(ToNum(Summarize(rs, sf, st), d), d, Double.MinValue)
+                                                              Return If(ToNum(SummaryOf(rs, sf), d), d, Double.MinValue)
                                                           End Function)
                 keys.Sort(Function(a, b) sums(a).CompareTo(sums(b)))
             Else

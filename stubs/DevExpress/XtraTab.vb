@@ -54,7 +54,9 @@ Namespace DevExpress.XtraTab
 
         Protected Overrides Sub OnControlRemoved(e As ControlEventArgs)
             MyBase.OnControlRemoved(e)
-            CheckPageChanged()
+            ' Removing the last page while it is selected leaves SelectedIndex past the end until the
+            ' TabControl selects another page (and raises SelectedIndexChanged).
+            If SelectedIndex < TabCount Then CheckPageChanged()
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
