@@ -394,6 +394,7 @@ Partial Public Class frmSeleccion
     ''' data is only reported.
     ''' </summary>
     Private Function GenerarPPTX_AveragePromoBenefit() As Boolean
+        If Not FechasElegidas() Then Return False
         Dim myTable As String = NombreTablaMaestra("tmpAvgPromoBenefit")
         Dim presentacion As Presentation = Nothing
         Try

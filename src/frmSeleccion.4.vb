@@ -12,6 +12,7 @@ Partial Public Class frmSeleccion
     ''' saves it under My Documents.
     ''' </summary>
     Private Sub GenerarExcel_PromotionalActivity()
+        If Not FechasElegidas() Then Exit Sub
         Dim myTablePromoBaskets As String = NombreTablaMaestra("tmpPromoActivity")
         Dim myTableModelosBaskets As String = NombreTablaMaestra("tmpPromoActivityModels")
         Dim myTableMarcaOrden As String = NombreTablaMaestra("tmpPromoActivityOrder")

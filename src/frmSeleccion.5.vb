@@ -80,11 +80,15 @@ Partial Public Class frmSeleccion
     ''' Documents. Without price ranges ConstruirSqlExcel_PricePisition has told the user already.
     ''' </summary>
     Private Sub GenerarExcel_PricePosition()
+        If Not FechasElegidas() Then Exit Sub
         Dim myTable As String = NombreTablaMaestra("tmpPricePosition")
         Dim myTableTop8models As String = NombreTablaMaestra("tmpPricePositionTop8")
         Dim workbook As IWorkbook = New Workbook
         Try
             Cursor.Current = Cursors.WaitCursor
+            ' Without ranges of its own InsertarDatosBaskets leaves the basket as XX / Nothing: the
+            ' default ranges, which BASKETS_TRA holds as country XX, basket 0.
+            If o_interval.Id_Basket Is Nothing Then o_interval.Id_Basket = "0"
             If GenerarTablaMaestra("Report", myTable, myTableTop8models, "") = "" Then
                 If SplashScreenManager.IsSplashFormVisible Then AvisarUsuario("There is no data for the basket in the selected period", MsgBoxStyle.Exclamation)
                 Exit Sub

@@ -274,6 +274,17 @@ Partial Public Class frmSeleccion
         Return nombre & "_" & System.Text.RegularExpressions.Regex.Replace(CStr(UserInfo.IdUser), "\W", "")
     End Function
 
+    ''' <summary>True when the from and to months are chosen (ComprobarFechas has read them into VarConsultas); else tells the user.</summary>
+    Private Function FechasElegidas() As Boolean
+        If Dev_LstAñoDesde.SelectedItem Is Nothing OrElse Dev_LstMesDesde.SelectedItem Is Nothing OrElse
+           Dev_LstAñoHasta.SelectedItem Is Nothing OrElse Dev_LstMesHasta.SelectedItem Is Nothing Then
+            MsgBox("Some time selection is missing", MsgBoxStyle.Critical, "360 Analyzer Tool")
+            Return False
+        End If
+        ComprobarFechas()
+        Return True
+    End Function
+
     ''' <summary>Closes the wait form of the basket outputs and tells the user texto.</summary>
     Private Sub AvisarUsuario(ByVal texto As String, ByVal estilo As MsgBoxStyle)
         SplashScreenManager.CloseForm(False)
