@@ -69,4 +69,24 @@ Public Class SelectionTests
         Assert.NotEmpty(f.Dev_LstBodyType.Items)
     End Sub
 
+    <Fact>
+    Public Sub UnmonitoredModelsAreListedOnlyWithShowAll()
+        Dim f = Ventana()
+        Pulsar(f, "Clear")
+        Dim oculto = Consulta("SELECT MIN(modelo) FROM vista_producto_seg_id WHERE pais='ES'")(0)
+        Dim marca = Consulta("SELECT MIN(marca) FROM vista_producto_seg_id WHERE modelo='" & oculto & "'")(0)
+        WebDs.MyReader("UPDATE vista_producto_seg_id SET monitorizada_es=0 WHERE pais='ES' AND modelo='" & oculto & "'", False, "", "")
+        Try
+            Elegir(f.Dev_LstPais, "ES")
+            Elegir(f.Dev_LstMarca, marca)
+            Assert.DoesNotContain(oculto, Elementos(f.Dev_LstModelo))
+            Pulsar(f, "Show all")
+            Elegir(f.Dev_LstMarca, marca)
+            Assert.Contains(oculto, Elementos(f.Dev_LstModelo))
+        Finally
+            WebDs.MyReader("UPDATE vista_producto_seg_id SET monitorizada_es=1 WHERE pais='ES' AND modelo='" & oculto & "'", False, "", "")
+            Pulsar(f, "Clear")
+        End Try
+    End Sub
+
 End Class
