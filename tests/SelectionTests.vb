@@ -89,4 +89,17 @@ Public Class SelectionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub BelowTheLineMenuSetsTheAdvertisingFilter()
+        Dim f = Ventana()
+        Pulsar(f, "No")
+        Assert.Equal("No", f.BarBelow.Caption)
+        Assert.Equal("0", VarProducto.Var_Publi)
+        Pulsar(f, "Yes")
+        Assert.Equal("1", VarProducto.Var_Publi)
+        Pulsar(f, "All")
+        Assert.Equal("", VarProducto.Var_Publi)
+        Assert.Equal(99, CInt(f.BarBelow.Tag))
+    End Sub
+
 End Class
