@@ -507,8 +507,26 @@ Namespace WebReference
                 If listEnd = 0 Then listEnd = e
                 ' right to left, so that the indexes above stay valid
                 If limit IsNot Nothing Then a.InsertRange(e, Seq("LIMIT", limit))
+                ' a batch's own SELECT with GROUP BY and no ORDER BY: rows in group key order, as SQL Server's sort-based grouping
+                Dim sorted = Not top OrElse selects.Count > 1 OrElse Not a(0).Isw("SELECT") OrElse (s + 1 < e AndAlso a(s + 1).Isw("DISTINCT")) OrElse
+                    (listEnd < e AndAlso a(listEnd).Isw("INTO")) OrElse blockTop.Any(Function(k) a(k).Isw("ORDER", "FOR"))
+                Dim g = blockTop.FirstOrDefault(Function(k) a(k).Isw("GROUP"))
+                Dim keys As New List(Of Tok)
+                If g > 0 AndAlso Not sorted Then
+                    Dim ge = blockTop.FirstOrDefault(Function(k) k > g AndAlso a(k).Isw("HAVING", "OPTION"))
+                    For Each key In SplitCommas(a.GetRange(g + 2, If(ge = 0, e, ge) - g - 2))
+                        If key.Exists(Function(t) t.Isw("ROLLUP", "CUBE", "GROUPING", "WITH", "ALL")) Then keys.Clear() : Exit For
+                        keys.AddRange(Seq(If(keys.Count = 0, "ORDER BY", ","), key, "NULLS FIRST"))
+                    Next
+                End If
                 Dim pv = blockTop.FirstOrDefault(Function(k) k > listEnd AndAlso a(k).Isw("PIVOT"))
-                If pv > 0 Then Pivot(a, pv, blockTop.Last(Function(k) k < pv AndAlso a(k).Isw("FROM")))
+                If pv > 0 Then
+                    Dim n = a.Count
+                    Dim pk = Pivot(a, pv, blockTop.Last(Function(k) k < pv AndAlso a(k).Isw("FROM")))
+                    e += a.Count - n
+                    If g = 0 AndAlso Not sorted AndAlso pk.Count > 0 Then keys = Seq("ORDER BY " & String.Join(" NULLS FIRST, ", pk) & " NULLS FIRST")
+                End If
+                a.InsertRange(e, keys)
                 If listEnd < e AndAlso a(listEnd).Isw("INTO") AndAlso top Then
                     Dim nameEnd = listEnd + 1
                     While nameEnd < a.Count AndAlso Not (a(nameEnd).Kind = TK.Word AndAlso SelectEnd.Contains(a(nameEnd).Text)) : nameEnd += 1 : End While
@@ -548,8 +566,9 @@ Namespace WebReference
         End Function
 
         ''' <summary>src PIVOT (agg(value) FOR col IN ([a], [b])) AS p becomes
-        ''' (SELECT other columns, agg(CASE WHEN col = 'a' THEN value END) AS a, ... FROM src GROUP BY other columns) AS p.</summary>
-        Private Sub Pivot(a As List(Of Tok), pv As Integer, from As Integer)
+        ''' (SELECT other columns, agg(CASE WHEN col = 'a' THEN value END) AS a, ... FROM src GROUP BY other columns) AS p;
+        ''' returns those other columns (alias-qualified) to order by.</summary>
+        Private Function Pivot(a As List(Of Tok), pv As Integer, from As Integer) As List(Of String)
             Dim source = a.GetRange(from + 1, pv - from - 1)
             Dim close = MatchParen(a, pv + 1)
             Dim spec = a.GetRange(pv + 2, close - pv - 2)
@@ -580,10 +599,12 @@ Namespace WebReference
             If afterEnd < a.Count AndAlso a(afterEnd).Isw("AS") Then afterEnd += 1
             If afterEnd < a.Count AndAlso (a(afterEnd).Kind = TK.Word OrElse a(afterEnd).Kind = TK.Quoted) AndAlso Not SelectEnd.Contains(a(afterEnd).Text) Then
                 replacement.AddRange(Seq("AS")) : replacement.Add(a(afterEnd).Copy()) : afterEnd += 1
+                others = others.Select(Function(c) a(afterEnd - 1).Text & "." & c).ToList
             End If
             a.RemoveRange(from + 1, afterEnd - from - 1)
             a.InsertRange(from + 1, replacement)
-        End Sub
+            Return others
+        End Function
 
     End Class
 
