@@ -4,7 +4,7 @@ Imports DevExpress.XtraPivotGrid
 Public Class ReportTests
 
     ''' <summary>Lays out Country x Year + Month with Regist. and Total APB for ES and GB, Nov 2025 - Oct 2026, and presses Generate.</summary>
-    Friend Shared Function Generar() As PivotGridControl
+    Friend Shared Function Generar(ParamArray medidas() As String) As PivotGridControl
         Dim f = Ventana()
         Pulsar(f, "Clear")
         Elegir(f.Dev_LstPais, "ES", "GB")
@@ -14,8 +14,9 @@ Public Class ReportTests
         Elegir(f.Dev_LstMesHasta, GetMesName(10))
         f.IC.MoverDimension("Country", InicioCubo.Panel.CuboVertical)
         f.IC.MoverDimension("Year + Month", InicioCubo.Panel.CuboHorizontal)
-        f.IC.MoverMedida("Regist.")
-        f.IC.MoverMedida("Total APB")
+        For Each m In If(medidas.Length > 0, medidas, {"Regist.", "Total APB"})
+            f.IC.MoverMedida(m)
+        Next
         Pulsar(f, "Generate")
         Return CType(DevTab.Controls(0), PivotGridControl)
     End Function
@@ -55,6 +56,14 @@ Public Class ReportTests
         Assert.Equal({"There must be at least one dimension in 'Vertical' or 'Horizontal'"}, Mensajes(Sub() Pulsar(f, "Generate")))
         f.IC.MoverDimension("Country", InicioCubo.Panel.CuboVertical)
         Assert.Equal({"There must be at least one measure"}, Mensajes(Sub() Pulsar(f, "Generate")))
+    End Sub
+
+    <Fact>
+    Public Sub TotalBrandAloneGetsItsFigures()
+        Dim pg = Generar("Total Brand")
+        Dim marca = String.Join("+", {"afsal", "bonus", "demo", "dsc", "extra", "finan", "govmt", "ins", "leas", "offer", "price", "rgall", "scrap", "stock", "test", "tradn"}.Select(Function(t) "isnull(" & t & "_b,0)"))
+        Dim porCoche = WebDs.MyReader("SELECT SUM((" & marca & ")*mat)/SUM(mat) AS a FROM vista_promociones WHERE pais IN ('ES','GB') AND fecha BETWEEN '20251101' AND '20261031' AND msdsc IS NULL AND msbest IS NULL", True, "", "Table").Tables(0).Rows(0)("a")
+        Assert.Equal(CDbl(porCoche), CDbl(pg.Cells.GetCellInfo(pg.Cells.ColumnCount - 1, 2).Value), 2)
     End Sub
 
 End Class
