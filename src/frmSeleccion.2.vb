@@ -743,9 +743,9 @@ Partial Public Class frmSeleccion
     End Function
 
     ''' <summary>The user's markets (usrMercados); with pounds only GB, as cargarPaises lists them.</summary>
-    Private Function PaisesUsuario() As List(Of String)
+    Private Function PaisesUsuario(enLibras As Boolean) As List(Of String)
         Dim strSQL As String = "SELECT Mercados FROM dbo.usrMercados WHERE IdUser='" & Replace(UserInfo.IdUser, "'", "''") & "'"
-        If chkPounds.Checked Then strSQL &= " AND Mercados='GB'"
+        If enLibras Then strSQL &= " AND Mercados='GB'"
         Dim ds As DataSet = WebDs.MyReader(strSQL & " ORDER BY 1", True, "SERVICE_KEY_PLACEHOLDER", "Table")
         Return ds.Tables("Table").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString.Trim).ToList
     End Function
@@ -754,7 +754,7 @@ Partial Public Class frmSeleccion
     ''' loaded, names); with none selected, all the user's markets.</summary>
     Private Function CodigosPais() As List(Of String)
         Dim codigos As List(Of String) = ValoresSeleccionados(Dev_LstPais).Select(Function(p) GetCodigoPais(p)).ToList
-        If codigos.Count = 0 Then codigos = PaisesUsuario()
+        If codigos.Count = 0 Then codigos = PaisesUsuario(chkPounds.Checked)
         Return codigos
     End Function
 
@@ -766,7 +766,7 @@ Partial Public Class frmSeleccion
     Private Function FiltroProducto(posicion As Integer) As String
         Dim aLst As String() = Split(lstList, ",")
         Dim condiciones As New List(Of String)
-        Dim paises As List(Of String) = If(posicion > 0, CodigosPais(), PaisesUsuario())
+        Dim paises As List(Of String) = If(posicion > 0, CodigosPais(), PaisesUsuario(chkPounds.Checked))
         If paises.Count > 0 Then
             condiciones.Add("pais IN (" & ListaSql(paises) & ")")
             If Not MostrarTodasMarcado() Then

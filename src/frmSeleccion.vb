@@ -270,13 +270,10 @@ Partial Public Class frmSeleccion
     ''' Lists the user's markets; with pounds only those whose prices are in pounds (GB).
     ''' </summary>
     Private Sub cargarPaises(enLibras As Boolean)
-        Dim strSQL As String = "SELECT Mercados FROM dbo.usrMercados WHERE IdUser='" & Replace(UserInfo.IdUser, "'", "''") & "'"
-        If enLibras Then strSQL &= " AND Mercados='GB'"
-        Dim ds As DataSet = WebDs.MyReader(strSQL & " ORDER BY 1", True, "SERVICE_KEY_PLACEHOLDER", "Table")
         With Dev_LstPais
             .Items.Clear()
-            For I As Integer = 0 To ds.Tables("Table").Rows.Count - 1
-                .Items.Add(ds.Tables("Table").Rows(I).Item(0).ToString)
+            For Each pais As String In PaisesUsuario(enLibras)
+                .Items.Add(pais)
             Next
             .SetSelected(0, False)
         End With

@@ -127,9 +127,10 @@ Namespace DevExpress.XtraCharts
         End Function
     End Class
 
-    Public Class IndicatorCollection
-        Inherits System.Collections.ObjectModel.Collection(Of Indicator)
-        Protected Overrides Sub InsertItem(index As Integer, item As Indicator)
+    ''' <summary>A collection whose every change marks the chart for redrawing.</summary>
+    Public Class ChartCollection(Of T)
+        Inherits System.Collections.ObjectModel.Collection(Of T)
+        Protected Overrides Sub InsertItem(index As Integer, item As T)
             MyBase.InsertItem(index, item) : ChartChanges.Touch()
         End Sub
         Protected Overrides Sub RemoveItem(index As Integer)
@@ -138,6 +139,10 @@ Namespace DevExpress.XtraCharts
         Protected Overrides Sub ClearItems()
             MyBase.ClearItems() : ChartChanges.Touch()
         End Sub
+    End Class
+
+    Public Class IndicatorCollection
+        Inherits ChartCollection(Of Indicator)
     End Class
 
     Public MustInherit Class SeriesViewBase
@@ -240,13 +245,7 @@ Namespace DevExpress.XtraCharts
     End Class
 
     Public Class SeriesPointCollection
-        Inherits System.Collections.ObjectModel.Collection(Of SeriesPoint)
-        Protected Overrides Sub InsertItem(index As Integer, item As SeriesPoint)
-            MyBase.InsertItem(index, item) : ChartChanges.Touch()
-        End Sub
-        Protected Overrides Sub ClearItems()
-            MyBase.ClearItems() : ChartChanges.Touch()
-        End Sub
+        Inherits ChartCollection(Of SeriesPoint)
     End Class
 
     Public Class Series
@@ -271,16 +270,7 @@ Namespace DevExpress.XtraCharts
     End Class
 
     Public Class SeriesCollection
-        Inherits System.Collections.ObjectModel.Collection(Of Series)
-        Protected Overrides Sub InsertItem(index As Integer, item As Series)
-            MyBase.InsertItem(index, item) : ChartChanges.Touch()
-        End Sub
-        Protected Overrides Sub RemoveItem(index As Integer)
-            MyBase.RemoveItem(index) : ChartChanges.Touch()
-        End Sub
-        Protected Overrides Sub ClearItems()
-            MyBase.ClearItems() : ChartChanges.Touch()
-        End Sub
+        Inherits ChartCollection(Of Series)
     End Class
 
     Public Class ConstantLine
@@ -295,16 +285,7 @@ Namespace DevExpress.XtraCharts
     End Class
 
     Public Class ConstantLineCollection
-        Inherits System.Collections.ObjectModel.Collection(Of ConstantLine)
-        Protected Overrides Sub InsertItem(index As Integer, item As ConstantLine)
-            MyBase.InsertItem(index, item) : ChartChanges.Touch()
-        End Sub
-        Protected Overrides Sub RemoveItem(index As Integer)
-            MyBase.RemoveItem(index) : ChartChanges.Touch()
-        End Sub
-        Protected Overrides Sub ClearItems()
-            MyBase.ClearItems() : ChartChanges.Touch()
-        End Sub
+        Inherits ChartCollection(Of ConstantLine)
     End Class
 
     Public Class Axis
