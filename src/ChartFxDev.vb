@@ -280,7 +280,7 @@ Module ChartFxDev
 
         Dim CantidadColumnas As Integer = data.Columns.Count
         Dim CantidadFilas As Integer = data.Rows.Count
-        Dim CantidadSeries As Integer = 1
+        Dim CantidadSeries As Integer = 2
 
         With MiGrafico
             .Data.Clear()
@@ -289,8 +289,8 @@ Module ChartFxDev
 
             For RowIndex = 0 To CantidadFilas - 1
 
-                ' Row r maps to series 2r+1, giving 1, 3, 5 and so on. Those odd series are moved
-                ' to the hidden secondary Y axis.
+                ' Row r's Y values go to series 2r and its sizes to series 2r+1 (1, 3, 5 and so on),
+                ' which is moved to the hidden secondary Y axis.
                 CantSeries = Cant_SeriesAgregadas + 1
 
                 If RowIndex = 0 Then
@@ -307,19 +307,19 @@ Module ChartFxDev
                 Next
 
                 campoactual = campoactual.Substring(0, campoactual.Length - 1)
-                .Series(RowIndex).Text = campoactual
+                .Series(CantSeries).Text = campoactual
                 cant_Seriesactual = 0
 
                 For ColIndex = CantidadColumnas - FrameMaxX To CantidadColumnas - 1 Step CantidadSeries
-                    ' Y comes from the column after ColIndex, which holds the second measure.
-                    .Data(RowIndex, cant_Seriesactual) = data.Rows(RowIndex).Item(ColIndex + 1).ToString()
+                    ' One point per column pair: Y comes from the column after ColIndex, which holds the second measure.
+                    .Data(CantSeries, cant_Seriesactual) = data.Rows(RowIndex).Item(ColIndex + 1).ToString()
 
                     If BubbleSize = 1 Then
-                        .Data(RowIndex, cant_Seriesactual + 1) = data.Rows(RowIndex).Item(ColIndex).ToString()
+                        .Data(Cant_SeriesAgregadas, cant_Seriesactual) = data.Rows(RowIndex).Item(ColIndex).ToString()
                     ElseIf BubbleSize = 2 Then '(4πr²)
-                        .Data(RowIndex, cant_Seriesactual + 1) = System.Math.Sqrt(CDbl(data.Rows(RowIndex).Item(ColIndex).ToString()) / (4 * Pi))
+                        .Data(Cant_SeriesAgregadas, cant_Seriesactual) = System.Math.Sqrt(CDbl(data.Rows(RowIndex).Item(ColIndex).ToString()) / (4 * Pi))
                     ElseIf BubbleSize = 3 Then '(4/3πr³)
-                        .Data(RowIndex, cant_Seriesactual + 1) = System.Math.Pow(CDbl(data.Rows(RowIndex).Item(ColIndex).ToString()) / ((4 / 3) * Pi), (1 / 3))
+                        .Data(Cant_SeriesAgregadas, cant_Seriesactual) = System.Math.Pow(CDbl(data.Rows(RowIndex).Item(ColIndex).ToString()) / ((4 / 3) * Pi), (1 / 3))
                     End If
 
                     .AxisX.Labels(cant_Seriesactual) = data.Columns(ColIndex).ToString.Replace(DataFields(1).ToString(), "").Replace(DataFields(0).ToString(), "")

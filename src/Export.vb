@@ -43,6 +43,8 @@ Public Module Export
             DevTab.Controls.Add(grid)
             informes.XtraTab.TabPages.Add(DevTab)
             informes.HabilitarBotones(True)
+            ' The file keeps a percent field's "{0}%" format but not its bar: a tab saved with bars gets them back.
+            If grid.GetFieldsByArea(DevExpress.XtraPivotGrid.PivotArea.DataArea).Exists(Function(g) g.CellFormat.FormatString = "{0}%") Then informes.MostrarOcultarPercentBar()
             informes.GrpChart.Visible = informes.ChkGraphics.Checked
             informes.cargarInformationInCube()
             informes.Focus()

@@ -502,6 +502,9 @@ Partial Public Class frmInformesDev
         ThBlack.ItemClick,
         ThBlue.ItemClick
 
+        ' The caption is the skin name; the next report tab reads the user's theme for its background.
+        frmSeleccion.DefaultLookAndFeel1.LookAndFeel.SetSkinStyle(e.Item.Caption)
+        Declaraciones.UserInfo.Tema = e.Item.Caption
     End Sub
     Private Sub BtnExportNormalHtml_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles BtnExportHtml.ItemClick
         Try

@@ -114,6 +114,19 @@ Public Class ReportWindowTests
     End Sub
 
     <Fact>
+    Public Sub ADarkThemeGivesTheNextReportTabAGrayBackground()
+        ReportTests.Generar()
+        Assert.Equal(Color.White, Informes.XtraTab.BackColor)
+        Pulsar(Informes, "Office 2010 Black")
+        Try
+            Pulsar(Ventana(), "Generate")
+            Assert.Equal(Color.LightGray, Informes.XtraTab.BackColor)
+        Finally
+            Pulsar(Informes, "DevExpress Style")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TotalsButtonHidesAndShowsEveryTotal()
         Dim pg = ReportTests.Generar()
         Pulsar(Informes, "Totals")
@@ -127,6 +140,9 @@ Public Class ReportWindowTests
     <Fact>
     Public Sub SavedCubeReopensInANewTabWithTheSameCells()
         Dim pg = ReportTests.Generar()
+        ' Sorted by November 2025's Regist.: ES first, where a descending sort by name alone puts GB.
+        pg.Cells.Selection = New Rectangle(0, 0, 1, 1)
+        Pulsar(Informes, "Sort rows")
         Dim f = Fichero("cube.pelravelCube")
         Assert.Empty(ConFichero("Save", f))
         Dim tabs = Informes.XtraTab.TabPages.Count
@@ -136,7 +152,18 @@ Public Class ReportWindowTests
         Dim otro = CType(DevTab.Controls(0), PivotGridControl)
         Assert.NotSame(pg, otro)
         Assert.Equal(Celdas(pg), Celdas(otro))
+        Assert.Equal("ES", Pais(otro, 0))
         Assert.Contains("Countries: ES, GB", DevTab.ToolTipText)
+        ' A percent measure comes back with the bar that Generate gave it.
+        Dim pc = ReportTests.Generar("Total APB%"), g = Fichero("percent.pelravelCube"), csv = Fichero("cells.csv")
+        Assert.Empty(ConFichero("Save", g))
+        Assert.Empty(ConFichero("Open", g))
+        Dim abierto = CType(DevTab.Controls(0), PivotGridControl)
+        Assert.NotNull(abierto.GetFieldsByArea(PivotArea.DataArea).Single().FieldEdit)
+        pc.ExportToCsv(csv)
+        Dim textos = File.ReadAllText(csv)
+        abierto.ExportToCsv(csv)
+        Assert.Equal(textos, File.ReadAllText(csv))
     End Sub
 
     <Fact>
@@ -421,6 +448,26 @@ Public Class ReportWindowTests
         Dim m = Mensajes(Sub() Pulsar(Informes, "By area difference."))
         Assert.StartsWith("Para dibujar un gráfico de burbujas se necesitan dos medidas", Assert.Single(m))
         Assert.Equal(tabs, AnalyzingPromotions.My.MyProject.Forms.frmChartfx.XtraTab.TabPages.Count)
+    End Sub
+
+    <Fact>
+    Public Sub BubblesPairEachRowsTotalApbWithItsRegistAsSize()
+        Dim pg = ReportTests.Generar()
+        Dim tamaños As New Dictionary(Of String, Func(Of Double, Double)) From {
+            {"By radio difference.", Function(x) x}, {"By area difference.", Function(x) Math.Sqrt(x / (4 * Math.PI))},
+            {"By volume difference.", Function(x) Math.Pow(x / (4 / 3 * Math.PI), 1 / 3)}}
+        For Each t In tamaños
+            Pulsar(Informes, t.Key)
+            Dim c = UltimoGrafico()
+            Assert.Equal(4, c.Data.Series)
+            For r = 0 To 1
+                ' A row's value cells alternate Regist. and Total APB, one pair per month.
+                Dim v = Valores(pg, r)
+                Assert.Equal(v.Count \ 2, c.Data.Points)
+                Assert.Equal(Redondos(Enumerable.Range(0, v.Count \ 2).Select(Function(p) v(2 * p + 1))), Redondos(Enumerable.Range(0, c.Data.Points).Select(Function(p) c.Data(2 * r, p))))
+                Assert.Equal(Redondos(Enumerable.Range(0, v.Count \ 2).Select(Function(p) t.Value(v(2 * p)))), Redondos(Enumerable.Range(0, c.Data.Points).Select(Function(p) c.Data(2 * r + 1, p))))
+            Next
+        Next
     End Sub
 
     <Fact>

@@ -1492,16 +1492,21 @@ Namespace DevExpress.XtraPivotGrid
         Public Sub SavePivotGridToFile(path As String, Optional saveData As Boolean = True)
             Dim ds As New DataSet("PivotGrid")
             Dim t = ds.Tables.Add("PivotFields")
-            For Each n In {"FieldName", "Name", "Caption", "Area", "AreaIndex", "Visible", "Tag", "SummaryType", "SortOrder", "CellFormatType", "CellFormat", "ValueFormatType", "ValueFormat", "FilterType", "Collapsed", "Width", "TopValueCount"}
+            For Each n In {"FieldName", "Name", "Caption", "Area", "AreaIndex", "Visible", "Tag", "SummaryType", "SortOrder", "CellFormatType", "CellFormat", "ValueFormatType", "ValueFormat", "FilterType", "Collapsed", "Width", "TopValueCount", "SortBySummary"}
                 t.Columns.Add(n, GetType(String))
             Next
             Dim fv = ds.Tables.Add("PivotFilters")
             fv.Columns.Add("Field", GetType(Integer)) : fv.Columns.Add("Value", GetType(String))
+            Dim sc = ds.Tables.Add("PivotSortConditions")
+            sc.Columns.Add("Field", GetType(Integer)) : sc.Columns.Add("Condition", GetType(Integer)) : sc.Columns.Add("Value", GetType(String))
             For i = 0 To Fields.Count - 1
                 Dim f = Fields(i)
                 t.Rows.Add(f.FieldName, f.Name, f.Caption, CInt(f.Area), f.Order, f.Visible, Convert.ToString(f.Tag), CInt(f.SummaryType), CInt(f.SortOrder),
                            CInt(f.CellFormat.FormatType), f.CellFormat.FormatString, CInt(f.ValueFormat.FormatType), f.ValueFormat.FormatString,
-                           CInt(f.FilterValues.FilterType), f.CollapsedAll, f.Width, f.TopValueCount)
+                           CInt(f.FilterValues.FilterType), f.CollapsedAll, f.Width, f.TopValueCount, Fields.IndexOf(f.SortBySummaryInfo.Field))
+                For Each c In f.SortBySummaryInfo.Conditions
+                    sc.Rows.Add(i, Fields.IndexOf(c.Field), Convert.ToString(c.Value, CultureInfo.InvariantCulture))
+                Next
                 For Each v In f.FilterValues.Values
                     fv.Rows.Add(i, Convert.ToString(v, CultureInfo.InvariantCulture))
                 Next
@@ -1530,6 +1535,7 @@ Namespace DevExpress.XtraPivotGrid
                 End If
                 Fields.Clear()
                 Dim table = TryCast(_ds, DataTable)
+                Dim tipo = Function(n As String) If(table IsNot Nothing AndAlso table.Columns.Contains(n), table.Columns(n).DataType, GetType(String))
                 For Each r As DataRow In ds.Tables("PivotFields").Rows
                     Dim f As New PivotGridField(CStr(r("FieldName")), CType(CInt(r("Area")), PivotArea)) With {
                         .Name = If(TryCast(r("Name"), String), ""), .Caption = If(TryCast(r("Caption"), String), ""), .Tag = If(IsDBNull(r("Tag")), Nothing, r("Tag")),
@@ -1539,9 +1545,17 @@ Namespace DevExpress.XtraPivotGrid
                     f.ValueFormat.FormatType = CType(CInt(r("ValueFormatType")), FormatType) : f.ValueFormat.FormatString = If(TryCast(r("ValueFormat"), String), "")
                     Fields.Add(f)
                     f.Order = CInt(r("AreaIndex")) : f.CollapsedAll = CBool(r("Collapsed"))
-                    Dim colType = If(table IsNot Nothing AndAlso table.Columns.Contains(f.FieldName), table.Columns(f.FieldName).DataType, GetType(String))
-                    Dim vals = ds.Tables("PivotFilters").Select("Field = " & (Fields.Count - 1)).Select(Function(x) Convert.ChangeType(x("Value"), colType, CultureInfo.InvariantCulture)).ToArray()
+                    Dim vals = ds.Tables("PivotFilters").Select("Field = " & (Fields.Count - 1)).Select(Function(x) Convert.ChangeType(x("Value"), tipo(f.FieldName), CultureInfo.InvariantCulture)).ToArray()
                     f.FilterValues.SetValues(vals, CType(CInt(r("FilterType")), PivotFilterType))
+                Next
+                ' The sorts by summary name other fields, so they are set once every field is back.
+                For i = 0 To Fields.Count - 1
+                    Dim s = CInt(ds.Tables("PivotFields").Rows(i)("SortBySummary"))
+                    If s >= 0 Then Fields(i).SortBySummaryInfo.Field = Fields(s)
+                    For Each c In ds.Tables("PivotSortConditions").Select("Field = " & i)
+                        Dim cf = Fields(CInt(c("Condition")))
+                        Fields(i).SortBySummaryInfo.Conditions.Add(New PivotGridFieldSortCondition(cf, Convert.ChangeType(c("Value"), tipo(cf.FieldName), CultureInfo.InvariantCulture)))
+                    Next
                 Next
             Finally
                 EndUpdate()

@@ -26,6 +26,18 @@ Namespace DevExpress.XtraTab
 
         Private shownPage As XtraTabPage
         Public Event SelectedPageChanged As TabPageChangedEventHandler
+        Private _backColor As Color = Color.Empty
+
+        ''' <summary>TabControl answers the system color whatever is set; this one keeps the color set, which its pages take on.</summary>
+        Public Overrides Property BackColor As Color
+            Get
+                Return If(_backColor.IsEmpty, MyBase.BackColor, _backColor)
+            End Get
+            Set(value As Color)
+                _backColor = value
+                OnBackColorChanged(EventArgs.Empty)
+            End Set
+        End Property
 
         Public Property SelectedTabPage As XtraTabPage
             Get
