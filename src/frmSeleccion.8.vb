@@ -188,7 +188,7 @@ Partial Public Class frmSeleccion
             Dim span As TimeSpan = Declaraciones.UserInfo.EndQuery - Declaraciones.UserInfo.StartQuery
             ' The query time is stored in seconds, for example 2500 ms becomes 2.5.
             Declaraciones.UserInfo.LastQueryTime = span.TotalMilliseconds / 1000
-            BarSeg.Caption = "Query time: " & Declaraciones.UserInfo.LastQueryTime.ToString("0.0") & " s"
+            BarSeg.Caption = "Query time: " & Declaraciones.UserInfo.LastQueryTime.ToString("0.00") & " s"
             Dim L2 As New List(Of String)
             L2.Add(Dev_LstMesDesde.SelectedItem.ToString)
             L2.Add(Dev_LstAñoDesde.SelectedItem.ToString)

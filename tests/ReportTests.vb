@@ -39,7 +39,7 @@ Public Class ReportTests
         Dim porCoche = WebDs.MyReader("SELECT SUM((" & apb & ")*mat)/SUM(mat) AS a FROM vista_promociones WHERE pais IN ('ES','GB') AND fecha BETWEEN '20251101' AND '20261031' AND msdsc IS NULL AND msbest IS NULL", True, "", "Table").Tables(0).Rows(0)("a")
         Assert.Equal(CDbl(porCoche), Total(pg, 2, 1), 2)
         Assert.Equal(24, UserInfo.NumReg)
-        Assert.Matches("^Query time: \d+\.\d s$", Ventana().BarSeg.Caption)
+        Assert.Matches("^Query time: \d+\.\d\d s$", Ventana().BarSeg.Caption)
     End Sub
 
     <Fact>

@@ -1,5 +1,5 @@
 ' Stands in for DevExpress.XtraTab (DevExpress.XtraEditors assembly): a tab control and its pages over
-' TabControl/TabPage, with SelectedTabPage and the SelectedPageChanged event.
+' TabControl/TabPage, with SelectedTabPage, the SelectedPageChanged event and a BackColor of its own.
 Namespace DevExpress.XtraTab
 
     Public Class TabPageChangedEventArgs
@@ -38,6 +38,17 @@ Namespace DevExpress.XtraTab
                 OnBackColorChanged(EventArgs.Empty)
             End Set
         End Property
+
+        ''' <summary>TabControl paints its own background with the system color, so the strip beside the page headers
+        ''' is painted over with the color set.</summary>
+        Protected Overrides Sub WndProc(ByRef m As Message)
+            MyBase.WndProc(m)
+            If m.Msg <> &HF OrElse _backColor.IsEmpty OrElse TabCount = 0 Then Return
+            Dim r = GetTabRect(TabCount - 1)
+            Using g = CreateGraphics(), b As New SolidBrush(_backColor)
+                g.FillRectangle(b, r.Right + 2, 0, Width - r.Right - 2, r.Bottom)
+            End Using
+        End Sub
 
         Public Property SelectedTabPage As XtraTabPage
             Get
