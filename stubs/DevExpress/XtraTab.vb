@@ -28,7 +28,7 @@ Namespace DevExpress.XtraTab
         Public Event SelectedPageChanged As TabPageChangedEventHandler
         Private _backColor As Color = Color.Empty
 
-        ''' <summary>TabControl answers the system color whatever is set; this one keeps the color set, which its pages take on.</summary>
+        ''' <summary>TabControl answers the system color whatever is set; this one keeps the color set.</summary>
         Public Overrides Property BackColor As Color
             Get
                 Return If(_backColor.IsEmpty, MyBase.BackColor, _backColor)
