@@ -30,6 +30,7 @@ Module ChartFxDev
         End With
 
         Dim data As DataTable = GetGridTable(mview)
+        If data Is Nothing Then MsgBox("No hay datos para dibujar el gráfico.", MsgBoxStyle.Information, "360 Analyzer Tool") : Exit Sub
 
         Dim RowFields As List(Of PivotGridField) = mview.GetFieldsByArea(PivotArea.RowArea)
         Dim colFields As List(Of PivotGridField) = mview.GetFieldsByArea(PivotArea.ColumnArea)
@@ -251,6 +252,7 @@ Module ChartFxDev
 
         Dim MiGrafico As New Chart
         Dim data As DataTable = GetGridTable(mview)
+        If data Is Nothing Then MsgBox("No hay datos para dibujar el gráfico.", MsgBoxStyle.Information, "360 Analyzer Tool") : Exit Sub
         Dim RowFields As List(Of PivotGridField) = mview.GetFieldsByArea(PivotArea.RowArea)
         Dim colFields As List(Of PivotGridField) = mview.GetFieldsByArea(PivotArea.ColumnArea)
         Dim DataFields As List(Of PivotGridField) = mview.GetFieldsByArea(PivotArea.DataArea)

@@ -331,6 +331,12 @@ Partial Public Module GenerarCubosDev
             SqlPromo = SqlPromo & ") "
             If VarProducto.Var_Pais.Contains("CR") Then SqlPromo &= WhereGSinModelo Else SqlPromo &= WhereG
 
+            'Condicion del filtro por publicidad, en la parte de NO Mystery Shopping (cuyas select ya filtran PUBLI), antes del group by de #m
+            If VarProducto.Var_Publi <> "" Then
+                SqlPromo &= " And PUBLI In (" & VarProducto.Var_Publi & ") "
+            End If
+            If UserInfo.acessOnlyAboveTheLine Then SqlPromo &= " And PUBLI=1 "
+
             '************************ FIN DE NO MYSTERY SHOPPING  *********************************************************************************
         End If
 
@@ -428,13 +434,6 @@ Partial Public Module GenerarCubosDev
         sqlCubo = sqlCubo & "And M.NUM_VELOCIDADES = P.num_velocidades "
         sqlCubo = sqlCubo & "And M.ACABADOS = P.acabados "
 
-        'Condicion para añadir en la join de #p y #m, se crea aquí, al final, pues el filtro por publicidad se 
-        '   hace en la parte de NO bCdn ya que da problemas al tener filtro la propia creación de la select de #m 
-        '   (por canales, filtraban el universo, los precios salia incorrecto y por tanto las medias y los %)
-        If VarProducto.Var_Publi <> "" Then
-            SqlPromo &= " And PUBLI In (" & VarProducto.Var_Publi & ") "
-        End If
-        If UserInfo.acessOnlyAboveTheLine Then SqlPromo &= " And PUBLI=1 "
 
         sqlCubo = sqlCubo & "And CM.FECHA_CM=M.FECHA "
         sqlCubo = sqlCubo & "And CM.PAIS_CM=M.PAIS "

@@ -98,6 +98,10 @@ Public Class frmConsultas
         frmSeleccion.ComprobarSelectores()
         frmSeleccion.ComprobarCubo()
         Try
+            If frmSeleccion.Dev_LstAñoDesde.SelectedItems.Count = 0 Or frmSeleccion.Dev_LstAñoHasta.SelectedItems.Count = 0 Or frmSeleccion.Dev_LstMesDesde.SelectedItems.Count = 0 Or frmSeleccion.Dev_LstMesHasta.SelectedItems.Count = 0 Then
+                MsgBox("A selection time is missing", MsgBoxStyle.Critical, "360 Analyzer Tool")
+                Exit Sub
+            End If
             Dim sql As String = "Select * from usrConsultas WHERE " &
             "CARPETA='" & SqlText(carpeta) & "' AND NOMBRE='" & SqlText(name) & "' AND IDUSER='" & SqlText(UserInfo.IdUser) & "' " &
             "AND PASSUSER='" & SqlText(UserInfo.PassUser) & "' "
@@ -112,10 +116,6 @@ Public Class frmConsultas
                 Else
                     Return
                 End If
-            End If
-            If frmSeleccion.Dev_LstAñoDesde.SelectedItems.Count = 0 Or frmSeleccion.Dev_LstAñoHasta.SelectedItems.Count = 0 Or frmSeleccion.Dev_LstMesDesde.SelectedItems.Count = 0 Or frmSeleccion.Dev_LstMesHasta.SelectedItems.Count = 0 Then
-                MsgBox("A selection time is missing", MsgBoxStyle.Critical, "360 Analyzer Tool")
-                Exit Sub
             End If
             Dim paises As String = ""
             Dim mispaises As String() = VarProducto.Var_Pais.Split(","c)
@@ -227,10 +227,10 @@ Public Class frmConsultas
             Dim sql As String = "DELETE from usrConsultas WHERE IDUSER='" & SqlText(UserInfo.IdUser) & "' and  CARPETA='" & SqlText(carpeta) & "' AND PASSUSER='" & SqlText(UserInfo.PassUser) & "'"
             Try
                 WebDs.MyReader(sql, False, "WEBDS_KEY_PLACEHOLDER", "Table")
+                lstCarpetas.Items.RemoveAt(lstCarpetas.SelectedIndex)
             Catch ex As Exception
                 XtraMessageBox.Show("Error deleting folder: " & vbCrLf & ex.Message, "360 Analyzer Tool", MessageBoxButtons.OK)
             End Try
-            lstCarpetas.Items.RemoveAt(lstCarpetas.SelectedIndex)
         End If
     End Sub
     Private Sub btnDeleteConsulta_Click(sender As Object, e As EventArgs) Handles btnDeleteConsulta.Click
@@ -250,10 +250,10 @@ Public Class frmConsultas
             Dim sql As String = "DELETE from usrConsultas WHERE IDUSER='" & SqlText(UserInfo.IdUser) & "' and CARPETA='" & SqlText(carpeta) & "' And NOMBRE ='" & SqlText(consulta) & "' AND PASSUSER='" & SqlText(UserInfo.PassUser) & "'"
             Try
                 WebDs.MyReader(sql, False, "WEBDS_KEY_PLACEHOLDER", "Table")
+                lstConsultas.Items.RemoveAt(lstConsultas.SelectedIndex)
             Catch ex As Exception
                 XtraMessageBox.Show("Error deleting query: " & vbCrLf & ex.Message, "360 Analyzer Tool", MessageBoxButtons.OK)
             End Try
-            lstConsultas.Items.RemoveAt(lstConsultas.SelectedIndex)
         End If
     End Sub
     Private Sub BorrarRegistroConsultausuario()

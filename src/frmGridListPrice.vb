@@ -16,7 +16,7 @@ Public Class frmGridListPrice
         Sqls = Sqls + " Select @columnas = coalesce(@columnas + '[' + cast(BASKET as varchar(100)) + '],', '')"
         Sqls = Sqls + " FROM (select distinct basket from BASKETS_VALOR_ANUAL) as DTM"
         Sqls = Sqls + " Set @columnas = left(@columnas,LEN(@columnas)-1)"
-        Sqls = Sqls + " Declare @SQLString nvarchar(500);"
+        Sqls = Sqls + " Declare @SQLString nvarchar(max);"
         Sqls = Sqls + " Set @SQLString = N'SELECT * FROM (SELECT COD_PAIS=CASE WHEN COD_PAIS=''GB'' then ''GB (£)'' else COD_PAIS END, BASKET,VALOR FROM BASKETS_VALOR_ANUAL) AS SourceTable PIVOT (AVG(VALOR) FOR BASKET IN (' + @columnas + ')) AS PivotTable;'"
         Sqls = Sqls + " EXECUTE sp_executesql @SQLString"
 
@@ -59,6 +59,7 @@ Public Class frmGridListPrice
                     Else
                         Sql = ""
                         MsgBox("Alguno de los valores no son numéricos")
+                        Exit Sub
                     End If
                 Next
             Next
@@ -66,6 +67,7 @@ Public Class frmGridListPrice
                 WebDs.MyReader(Sql.ToString, False, "Pd37Gs5h", "")
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
 

@@ -18,6 +18,8 @@ Partial Public Class frmInformesDev
     ''' 300 on a 600-high form gives 0.5.
     ''' </summary>
     Private porcSplit As Double
+    ' The Wingdings font of the "Gr" cells, made once and shared by every cell draw.
+    Private Shared ReadOnly FuenteGr As New Font("Wingdings", 14, FontStyle.Bold)
     Friend WithEvents chkNombreColumnas As DevExpress.XtraBars.BarCheckItem
     Friend WithEvents chkExportInformacionCubo As DevExpress.XtraBars.BarCheckItem
     Friend WithEvents chkLeyend As CheckEdit
@@ -63,7 +65,7 @@ Partial Public Class frmInformesDev
                 ' The "Gr" cells hold single character codes that are shown in Wingdings. Each of
                 ' the three codes gets its own colour, and any other text keeps the default
                 ' colour.
-                e.Appearance.Font = New Font("Wingdings", 14, FontStyle.Bold)
+                e.Appearance.Font = FuenteGr
                 e.Appearance.TextOptions.HAlignment = HorzAlignment.Center
 
                 Dim value As String = CType(CType(e, PivotCustomDrawCellBaseEventArgs).DisplayText, String)
@@ -257,19 +259,20 @@ Partial Public Class frmInformesDev
         End Try
     End Function
     Private Sub frmInformesDev_FormClosed(sender As Object, e As FormClosedEventArgs)
-
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf GLOBALERRORHANDLER
+        RemoveHandler Application.ThreadException, AddressOf THREADERRORHANDLER
     End Sub
     Private Sub frmInformes2_FormClosing(sender As Object, e As FormClosingEventArgs)
 
     End Sub
     ''' <summary>
-    ''' Registered on load for unhandled exceptions. It takes no action.
+    ''' Registered on load for unhandled exceptions: the user is shown the error.
     ''' </summary>
     Private Sub GLOBALERRORHANDLER(ByVal sender As Object, ByVal args As UnhandledExceptionEventArgs)
-        Return
+        MsgBox(CType(args.ExceptionObject, Exception).Message, MsgBoxStyle.Critical, "360 Analyzer Tool")
     End Sub
     Private Sub THREADERRORHANDLER(ByVal sender As Object, ByVal args As ThreadExceptionEventArgs)
-        Return
+        MsgBox(args.Exception.Message, MsgBoxStyle.Critical, "360 Analyzer Tool")
     End Sub
     Private Sub frmInformesDev_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
         AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf GLOBALERRORHANDLER
@@ -327,17 +330,18 @@ Partial Public Class frmInformesDev
     ''' </summary>
     Private Function CambiarClave(ByVal nombreClave As String, ByVal nombreApp As String, ByVal CrearoBorrar As Boolean) As Boolean
         Try
-            Dim rootRegistro As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows NT\CurrentVersion\AppCompatFlags\Layers",
+            Using rootRegistro As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows NT\CurrentVersion\AppCompatFlags\Layers",
                                                                               True)
-            ' A path that contains spaces and is not already quoted is wrapped in double quotes.
-            If Not nombreApp.StartsWith(Chr(34)) AndAlso nombreApp.IndexOf(" ") > -1 Then
-                nombreApp = Chr(34) & nombreApp & Chr(34)
-            End If
-            If CrearoBorrar = True Then
-                rootRegistro.SetValue(nombreClave, nombreApp)
-            Else
-                rootRegistro.DeleteValue(nombreClave)
-            End If
+                ' A path that contains spaces and is not already quoted is wrapped in double quotes.
+                If Not nombreApp.StartsWith(Chr(34)) AndAlso nombreApp.IndexOf(" ") > -1 Then
+                    nombreApp = Chr(34) & nombreApp & Chr(34)
+                End If
+                If CrearoBorrar = True Then
+                    rootRegistro.SetValue(nombreClave, nombreApp)
+                Else
+                    rootRegistro.DeleteValue(nombreClave)
+                End If
+            End Using
             Return True
         Catch ex As Exception
             Return False
@@ -445,6 +449,7 @@ Partial Public Class frmInformesDev
         End If
         'Adding the attachment
         Dim sendAttd As New Attachment(Attachment)
+        sendAttd.Dispose()
         ' Backslashes in the attachment path are turned into forward slashes for the URI.
         sb.Append("attach=" & Attachment.Replace("\", "/"))
         System.Diagnostics.Process.Start(sb.ToString)
@@ -454,9 +459,7 @@ Partial Public Class frmInformesDev
                      ByVal EM_Body As String, ByVal EM_Attachment As String,
                      ByVal Display As Boolean) As Object
 
-        ' With On Error Resume Next, a failing MAPI step is skipped and the function still returns
-        ' True.
-        On Error Resume Next
+        ' A failing MAPI step raises its error to the caller, which shows it.
         Dim Session As New MSMAPI.MAPISession
         Dim Message As New MSMAPI.MAPIMessages
         With Session

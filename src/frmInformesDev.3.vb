@@ -91,17 +91,21 @@ Partial Public Class frmInformesDev
 
                 ' The percent bar is toggled once before building the document and once after the
                 ' export, so the grid is exported with its bar state flipped and then put back.
-                ' The two calls must stay paired around both CreateDocument and ExportToXlsx, or
-                ' the grid is left in the flipped state.
+                ' Finally keeps the two calls paired even when the export fails.
                 If TienePercentBar() Then
                     MostrarOcultarPercentBar()
-                    link.CreateDocument()
-                    link.ExportToXlsx(ExportFilePath, options)
-                    MostrarOcultarPercentBar()
+                    Try
+                        link.CreateDocument()
+                        link.ExportToXlsx(ExportFilePath, options)
+                    Finally
+                        MostrarOcultarPercentBar()
+                    End Try
                 Else
                     link.CreateDocument()
                     link.ExportToXlsx(ExportFilePath, options)
                 End If
+                link.Dispose()
+                ps.Dispose()
 
                 ' The file is opened with its associated program only if the export actually wrote
                 ' it.
@@ -292,16 +296,21 @@ Partial Public Class frmInformesDev
                 End If
 
                 ' The percent bar is flipped for the document build and the export, then flipped
-                ' back. Keep the two toggle calls paired around both steps.
+                ' back, also when the export fails.
                 If TienePercentBar() Then
                     MostrarOcultarPercentBar()
-                    link.CreateDocument()
-                    link.ExportToXls(ExportFilePath, options)
-                    MostrarOcultarPercentBar()
+                    Try
+                        link.CreateDocument()
+                        link.ExportToXls(ExportFilePath, options)
+                    Finally
+                        MostrarOcultarPercentBar()
+                    End Try
                 Else
                     link.CreateDocument()
                     link.ExportToXls(ExportFilePath, options)
                 End If
+                link.Dispose()
+                ps.Dispose()
 
                 If File.Exists(ExportFilePath) Then
                     Process.Start(ExportFilePath)

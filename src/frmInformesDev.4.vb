@@ -96,7 +96,6 @@ Partial Public Class frmInformesDev
                 If g.Caption.Contains("%") Then
                     If Not g.FieldEdit Is Nothing Then
                         tiene = True
-                        grid.EndUpdate()
                         Exit For
                     End If
                 End If
@@ -173,8 +172,8 @@ Partial Public Class frmInformesDev
             Dim x As Integer = 0,
                 datafilter As DevExpress.XtraPivotGrid.PivotGridField = Nothing
             ' The export is split by exactly one visible filter-area field, ignoring
-            ' INFORMATION_CUBE. With none or with two or more, the user is told and nothing is
-            ' exported.
+            ' INFORMATION_CUBE. With none or with two or more, the user is told, Excel is quit and
+            ' nothing is exported.
             For Each f As DevExpress.XtraPivotGrid.PivotGridField In grid.Fields
                 If f.Area = DevExpress.XtraPivotGrid.PivotArea.FilterArea And f.Caption <> "INFORMATION_CUBE" And f.Visible Then
                     x = x + 1
@@ -183,9 +182,11 @@ Partial Public Class frmInformesDev
             Next
             If x = 0 Then
                 MsgBox("Tiene que haber una dimensión en filtros.", MsgBoxStyle.Information, "360 Analyzer Tool")
+                xl.Quit()
                 Exit Sub
             ElseIf x > 1 Then
                 MsgBox("Tiene que haber una sóla dimensión en filtros.", MsgBoxStyle.Information, "360 Analyzer Tool")
+                xl.Quit()
                 Exit Sub
             End If
             ' The visible values are copied before the loop because the loop narrows the filter to
@@ -270,9 +271,12 @@ Partial Public Class frmInformesDev
             If formato = "XLSX" Then
                 If tienePercentBar() Then
                     MostrarOcultarPercentBar()
-                    printaleComponentLink.CreateDocument()
-                    printaleComponentLink.ExportToXlsx(file, xlsxOptions)
-                    MostrarOcultarPercentBar()
+                    Try
+                        printaleComponentLink.CreateDocument()
+                        printaleComponentLink.ExportToXlsx(file, xlsxOptions)
+                    Finally
+                        MostrarOcultarPercentBar()
+                    End Try
                 Else
                     printaleComponentLink.CreateDocument()
                     printaleComponentLink.ExportToXlsx(file, xlsxOptions)
@@ -280,9 +284,12 @@ Partial Public Class frmInformesDev
             Else
                 If tienePercentBar() Then
                     MostrarOcultarPercentBar()
-                    printaleComponentLink.CreateDocument()
-                    printaleComponentLink.ExportToXls(file, xlsOptions)
-                    MostrarOcultarPercentBar()
+                    Try
+                        printaleComponentLink.CreateDocument()
+                        printaleComponentLink.ExportToXls(file, xlsOptions)
+                    Finally
+                        MostrarOcultarPercentBar()
+                    End Try
                 Else
                     printaleComponentLink.CreateDocument()
                     printaleComponentLink.ExportToXls(file, xlsOptions)
@@ -344,9 +351,12 @@ Partial Public Class frmInformesDev
                 If formato = "XLSX" Then
                     If tienePercentBar() Then
                         MostrarOcultarPercentBar()
-                        printaleComponentLink2.CreateDocument()
-                        printaleComponentLink2.ExportToXlsx(file2, xlsxOptions)
-                        MostrarOcultarPercentBar()
+                        Try
+                            printaleComponentLink2.CreateDocument()
+                            printaleComponentLink2.ExportToXlsx(file2, xlsxOptions)
+                        Finally
+                            MostrarOcultarPercentBar()
+                        End Try
                     Else
                         printaleComponentLink2.CreateDocument()
                         printaleComponentLink2.ExportToXlsx(file2, xlsxOptions)
@@ -354,9 +364,12 @@ Partial Public Class frmInformesDev
                 Else
                     If tienePercentBar() Then
                         MostrarOcultarPercentBar()
-                        printaleComponentLink2.CreateDocument()
-                        printaleComponentLink2.ExportToXls(file2, xlsOptions)
-                        MostrarOcultarPercentBar()
+                        Try
+                            printaleComponentLink2.CreateDocument()
+                            printaleComponentLink2.ExportToXls(file2, xlsOptions)
+                        Finally
+                            MostrarOcultarPercentBar()
+                        End Try
                     Else
                         printaleComponentLink2.CreateDocument()
                         printaleComponentLink2.ExportToXls(file2, xlsOptions)
@@ -427,7 +440,7 @@ Partial Public Class frmInformesDev
 NetFrame:
         If (pivotGrid.GetFieldsByArea(DevExpress.XtraPivotGrid.PivotArea.DataArea).Count > 1) Then
             sb.Append(cellInfo.DataField)
-        Else
+        ElseIf sb.Length > 0 Then
             sb.Remove(sb.Length - Me.separatorString.Length, Me.separatorString.Length)
         End If
         Return sb.ToString()

@@ -88,12 +88,12 @@ Partial Public Class frmInformesDev
                     Pgrid = e.Page.Controls(0)
 
                     Try
+                        frmTopN_Totals.Close()
+                        frmLstCamposCubo.Close()
                         For Each Tab_Actual In XtraTab.TabPages
                             Ctr_PgridControl = Tab_Actual.Controls(0)
                             Ctr_PgridControl.DestroyCustomization()
                         Next
-                        frmTopN_Totals.Close()
-                        frmLstCamposCubo.Close()
                     Catch ex As Exception
 
                     End Try
@@ -180,6 +180,7 @@ Partial Public Class frmInformesDev
             diagram = Nothing
 
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "360 Analyzer Tool")
 
         End Try
     End Sub
@@ -285,7 +286,7 @@ Partial Public Class frmInformesDev
     End Sub
 
     Private Sub chkLeyend_CheckedChanged(sender As Object, e As EventArgs)
-        ChartDev.Legend.Visibility = Not chkLeyend.Checked
+        ChartDev.Legend.Visibility = If(chkLeyend.Checked, DefaultBoolean.True, DefaultBoolean.False)
     End Sub
 
 #Region "Opciones del gráfico"

@@ -163,26 +163,26 @@ Partial Public Class frmReport
             If grpTitMsbest.Visible = True Then
                 xlSheet.cells(filaMSBEST, 2) = "MSBEST"
             End If
-            xlSheet.cells(filaDSC, 2) = "DSC"
-            xlSheet.cells(filaSTOCK, 2) = "STOCK"
-            xlSheet.cells(filaAFSAL, 2) = "AFSAL"
-            xlSheet.cells(filaEXTRA, 2) = "EXTRA"
-            xlSheet.cells(filaGOVMT, 2) = "GOVMT"
-            xlSheet.cells(filaINS, 2) = "INS"
-            xlSheet.cells(filaOFFER, 2) = "OFFER"
-            xlSheet.cells(filaPRICE, 2) = "PRICE"
-            xlSheet.cells(filaTEST, 2) = "TEST"
-            xlSheet.cells(filaFINAN, 2) = "FINAN"
-            xlSheet.cells(filaLEAS, 2) = "LEAS"
-            xlSheet.cells(filaTRADN, 2) = "TRADN"
-            xlSheet.cells(filaSCRAP, 2) = "SCRAP"
-            xlSheet.cells(filaDEMO, 2) = "DEMO"
-            xlSheet.cells(filaRGALL, 2) = "RGALL"
-            xlSheet.cells(filaBONUS, 2) = "BONUS"
-            xlSheet.cells(filaNOPRO, 2) = "NOPRO"
-            ' Formats the label block in column B, from row 4 down to the NOPRO row, since NOPRO
-            ' is the last category in the fixed order.
-            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaNOPRO, 2))
+            If grpTitDsc.Visible = True Then xlSheet.cells(filaDSC, 2) = "DSC"
+            If grpTitStock.Visible = True Then xlSheet.cells(filaSTOCK, 2) = "STOCK"
+            If grpTitAfsal.Visible = True Then xlSheet.cells(filaAFSAL, 2) = "AFSAL"
+            If grpTitExtra.Visible = True Then xlSheet.cells(filaEXTRA, 2) = "EXTRA"
+            If grpTitGovmt.Visible = True Then xlSheet.cells(filaGOVMT, 2) = "GOVMT"
+            If grpTitIns.Visible = True Then xlSheet.cells(filaINS, 2) = "INS"
+            If grpTitOffer.Visible = True Then xlSheet.cells(filaOFFER, 2) = "OFFER"
+            If grpTitPrice.Visible = True Then xlSheet.cells(filaPRICE, 2) = "PRICE"
+            If grpTitTest.Visible = True Then xlSheet.cells(filaTEST, 2) = "TEST"
+            If grpTitFinan.Visible = True Then xlSheet.cells(filaFINAN, 2) = "FINAN"
+            If grpTitLeas.Visible = True Then xlSheet.cells(filaLEAS, 2) = "LEAS"
+            If grpTitTradn.Visible = True Then xlSheet.cells(filaTRADN, 2) = "TRADN"
+            If grpTitScrap.Visible = True Then xlSheet.cells(filaSCRAP, 2) = "SCRAP"
+            If grpTitDemo.Visible = True Then xlSheet.cells(filaDEMO, 2) = "DEMO"
+            If grpTitRgall.Visible = True Then xlSheet.cells(filaRGALL, 2) = "RGALL"
+            If grpTitBonus.Visible = True Then xlSheet.cells(filaBONUS, 2) = "BONUS"
+            If grpTitNopro.Visible = True Then xlSheet.cells(filaNOPRO, 2) = "NOPRO"
+            ' Formats the label block in column B, from row 4 down to the last shown category,
+            ' the row before the spacer (filaSUMA - 1).
+            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaSUMA - 2, 2))
                 .HorizontalAlignment = Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignCenter
                 .VerticalAlignment = Microsoft.Office.Interop.Excel.XlVAlign.xlVAlignBottom
                 .WrapText = False
@@ -195,43 +195,43 @@ Partial Public Class frmReport
             End With
             ' Clears any diagonal lines, then draws thin outer and inner borders around every
             ' label cell.
-            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaNOPRO, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlDiagonalDown)
+            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaSUMA - 2, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlDiagonalDown)
                 .LineStyle = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone
             End With
-            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaNOPRO, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlDiagonalUp)
+            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaSUMA - 2, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlDiagonalUp)
                 .LineStyle = Microsoft.Office.Interop.Excel.XlLineStyle.xlLineStyleNone
             End With
-            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaNOPRO, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeLeft)
+            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaSUMA - 2, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeLeft)
                 .LineStyle = Microsoft.Office.Interop.Excel.XlLineStyle.xlContinuous
                 .ColorIndex = 0
                 .TintAndShade = 0
                 .Weight = Microsoft.Office.Interop.Excel.XlBorderWeight.xlThin
             End With
-            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaNOPRO, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeTop)
+            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaSUMA - 2, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeTop)
                 .LineStyle = Microsoft.Office.Interop.Excel.XlLineStyle.xlContinuous
                 .ColorIndex = 0
                 .TintAndShade = 0
                 .Weight = Microsoft.Office.Interop.Excel.XlBorderWeight.xlThin
             End With
-            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaNOPRO, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeBottom)
+            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaSUMA - 2, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeBottom)
                 .LineStyle = Microsoft.Office.Interop.Excel.XlLineStyle.xlContinuous
                 .ColorIndex = 0
                 .TintAndShade = 0
                 .Weight = Microsoft.Office.Interop.Excel.XlBorderWeight.xlThin
             End With
-            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaNOPRO, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeRight)
+            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaSUMA - 2, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeRight)
                 .LineStyle = Microsoft.Office.Interop.Excel.XlLineStyle.xlContinuous
                 .ColorIndex = 0
                 .TintAndShade = 0
                 .Weight = Microsoft.Office.Interop.Excel.XlBorderWeight.xlThin
             End With
-            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaNOPRO, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlInsideVertical)
+            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaSUMA - 2, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlInsideVertical)
                 .LineStyle = Microsoft.Office.Interop.Excel.XlLineStyle.xlContinuous
                 .ColorIndex = 0
                 .TintAndShade = 0
                 .Weight = Microsoft.Office.Interop.Excel.XlBorderWeight.xlThin
             End With
-            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaNOPRO, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlInsideHorizontal)
+            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaSUMA - 2, 2)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlInsideHorizontal)
                 .LineStyle = Microsoft.Office.Interop.Excel.XlLineStyle.xlContinuous
                 .ColorIndex = 0
                 .TintAndShade = 0
@@ -239,7 +239,7 @@ Partial Public Class frmReport
             End With
             ' A solid fill in the background theme colour, darkened by about 15 percent, shades
             ' the label column.
-            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaNOPRO, 2)).Interior
+            With xlSheet.Range(xlSheet.cells(4, 2), xlSheet.cells(filaSUMA - 2, 2)).Interior
                 .Pattern = Microsoft.Office.Interop.Excel.XlPattern.xlPatternSolid
                 .PatternColorIndex = Microsoft.Office.Interop.Excel.XlPattern.xlPatternAutomatic
                 .ThemeColor = Microsoft.Office.Interop.Excel.XlThemeColor.xlThemeColorDark1
@@ -317,11 +317,11 @@ Partial Public Class frmReport
             CurrentThread.CurrentCulture = cultureAct
             XtraMessageBox.Show("Error exporting data: " & vbCrLf & ex.Message, "360 Analyzer Tool", MessageBoxButtons.OK)
             If Not oBooks Is Nothing Then
-                oBooks.SaveAs(rutaImg, Microsoft.Office.Interop.Excel.XlFileFormat.xlExcel8)
+                If rutaImg <> "" Then oBooks.SaveAs(rutaImg, Microsoft.Office.Interop.Excel.XlFileFormat.xlExcel8)
                 CType(oBooks, Microsoft.Office.Interop.Excel._Workbook).Close()
             End If
             If Not oBooks Is Nothing Then oBooks = Nothing
-            If Not wb Is Nothing Then wb = Nothing
+            If Not wb Is Nothing Then wb.Quit() : wb = Nothing
         Finally
             CurrentThread.CurrentCulture = cultureAct
             ' Resets the wait cursor whether the export succeeded or failed.
@@ -355,7 +355,7 @@ Partial Public Class frmReport
     ''' brand, dealer and taxes parts X_B, X_D, X_T. The margins (MARFIX, MARVAR) and mystery
     ''' shopping (MSDSC, MSBEST) rows show only to users with access to them (usrAccessPromos;
     ''' mystery shopping also needs UserInfo.accessMysteryShopping); every other type always has
-    ''' its row, since the export labels all of them. NOPRO has no column: its row stays empty.
+    ''' its row. NOPRO has no column: its row stays empty.
     ''' </summary>
     Public Sub MostrarVersiones(pulsada As String, seleccionadas As IEnumerable(Of String))
         If String.IsNullOrEmpty(VarConsultas.FechaDesdeFormat2) Then

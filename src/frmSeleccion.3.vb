@@ -118,6 +118,7 @@ Partial Public Class frmSeleccion
             is_selected_MSDSC = False
 
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "360 Analyzer Tool")
         Finally
             ' Finally restores the cursor even when a step above throws.
             Cursor.Current = Cursors.Default
@@ -170,10 +171,10 @@ Partial Public Class frmSeleccion
         meses = New List(Of String)
 
 
-        ' Stepping starts on the day of fInicio, so a month is listed only if that day still falls
+        ' Stepping starts on the day of fInicio; a month is listed when its first day falls
         ' within fFin. Example: fInicio 15 Mar and fFin 10 Dec of the same year list Mar through
-        ' Nov.
-        Do While fechaD <= fechaH
+        ' Dec.
+        Do While New DateTime(fechaD.Year, fechaD.Month, 1) <= fechaH
             ' ExisteString prevents the same month name from being added twice.
             If ExisteString(GetMesName(fechaD.Month), meses) = False Then
                 meses.Add(GetMesName(fechaD.Month))
@@ -511,22 +512,22 @@ Partial Public Class frmSeleccion
 
         Select1 = Select1 & " select "
         ' Each brand gets three values: the difference from SEAT, its sign as '+', '-' or '', and
-        ' the difference as a percentage of the annual value. Example: basket 1200, SEAT 1000,
-        ' valorAnual 20000 gives 200, '+' and 1.
-        Select1 = Select1 & " APBbasket-APBseat as basket1,basket2=case when SIGN(APBbasket-APBseat)=1 then '+' when SIGN(APBbasket-APBseat)=-1 then '-' else '' end,round(((APBbasket-APBseat) / valorAnual) * 100,0) as basket3,"
-        Select1 = Select1 & " APBskoda-APBseat as skoda1,skoda2=case when SIGN(APBskoda-APBseat)=1 then '+' when SIGN(APBskoda-APBseat)=-1 then '-' else '' end,round(((APBskoda-APBseat) / valorAnual) * 100,0) as skoda3,"
-        Select1 = Select1 & " APBvw-APBseat as vw1,vw2=case when SIGN(APBvw-APBseat)=1 then '+' when SIGN(APBvw-APBseat)=-1 then '-' else '' end,round(((APBvw-APBseat) / valorAnual) * 100,0) as vw3 "
+        ' the difference as a percentage of the annual value (0 without one). Example: basket 1200,
+        ' SEAT 1000, valorAnual 20000 gives 200, '+' and 1.
+        Select1 = Select1 & " APBbasket-APBseat as basket1,basket2=case when SIGN(APBbasket-APBseat)=1 then '+' when SIGN(APBbasket-APBseat)=-1 then '-' else '' end,isnull(round(((APBbasket-APBseat) / nullif(valorAnual,0)) * 100,0),0) as basket3,"
+        Select1 = Select1 & " APBskoda-APBseat as skoda1,skoda2=case when SIGN(APBskoda-APBseat)=1 then '+' when SIGN(APBskoda-APBseat)=-1 then '-' else '' end,isnull(round(((APBskoda-APBseat) / nullif(valorAnual,0)) * 100,0),0) as skoda3,"
+        Select1 = Select1 & " APBvw-APBseat as vw1,vw2=case when SIGN(APBvw-APBseat)=1 then '+' when SIGN(APBvw-APBseat)=-1 then '-' else '' end,isnull(round(((APBvw-APBseat) / nullif(valorAnual,0)) * 100,0),0) as vw3 "
         Select1 = Select1 & " from #a "
 
         dsBasket = WebDs.MyReader(Select1, True, "WEBDS_KEY_PLACEHOLDER", "Table")
 
         Dim bbasket As Boolean = True
-        Dim bseat As Boolean = True
+        Dim bseat As Boolean = dsBasket.Tables(1).Rows.Count = 1
         Dim bskoda As Boolean = True
         Dim bvw As Boolean = True
 
-        ' The flags start as True, so if the second result set does not have exactly one row,
-        ' every line is attempted. A brand whose APB came back as 0 is left out of the text.
+        ' Without exactly one row in the second result set (no basket row in table2) bseat is
+        ' False and the text stays empty. A brand whose APB came back as 0 is left out of the text.
         If dsBasket.Tables(1).Rows.Count = 1 Then
             bbasket = CInt(dsBasket.Tables(0).Rows(0)("APBbasket")) <> 0
             bseat = CInt(dsBasket.Tables(0).Rows(0)("APBseat")) <> 0

@@ -180,7 +180,7 @@ Partial Public Class frmSeleccion
                 strQuery += " select a.pais as Market,Segmento,'TOTAL' as Marca,'' as Orden,'TOTAL' as Modelo,"
                 strQuery += strings(1)
                 strQuery += " from " + myTablePromoBaskets + " a," + myTableModelosBaskets + " b where a.ID_BASKET_BASKET=b.ID_BASKET_BASKET "
-                strQuery += " and a.ID_BASKET_BASKET=" + dataBaskets(0, y)
+                strQuery += " and a.marca=b.MARCA and a.modelo=b.MODELO and a.ID_BASKET_BASKET=" + dataBaskets(0, y)
                 strQuery += " group by a.pais,Segmento,fecha"
                 strQuery += " ) a"
                 strQuery += " group by Market,Marca,Orden,Modelo"
@@ -256,7 +256,7 @@ Partial Public Class frmSeleccion
                 strQuery += " select a.pais as Market,Segmento,'TOTAL' as Marca,'' as Orden,'TOTAL' as Modelo,"
                 strQuery += strings(1)
                 strQuery += " from " + myTablePromoBaskets + " a," + myTableModelosBaskets + " b where a.ID_BASKET_BASKET=b.ID_BASKET_BASKET "
-                strQuery += " and a.ID_BASKET_BASKET=" + dataBaskets(0, y)
+                strQuery += " and a.marca=b.MARCA and a.modelo=b.MODELO and a.ID_BASKET_BASKET=" + dataBaskets(0, y)
                 strQuery += " group by a.pais,Segmento,fecha"
                 strQuery += " ) a"
                 strQuery += " group by Market,Marca,Orden,Modelo"
@@ -444,7 +444,7 @@ Partial Public Class frmSeleccion
             workSheetEstudio.Cells(3, 0).Value = "Time Frame: " + MesDesdeNumero(beginDate.Month) + "/" + CStr(beginDate.Year) + " - " + MesDesdeNumero(endDate.Month) + "/" + CStr(endDate.Year)
 
 
-            For i As Integer = UBound(arrayBaskets, 2) To 12 - 1
+            For i As Integer = UBound(arrayBaskets, 2) + 1 To 12 - 1
                 workSheetEstudio.Rows(10 + i).Visible = False
             Next
             workSheetEstudio = workbook.Worksheets("Cover")

@@ -190,10 +190,9 @@ Partial Public Class frmSeleccion
             ' The inner query turns each row's total into a per-unit price. The outer
             ' sum(precio*mat)/sum(mat) then gives a mat-weighted mean. Totals of 40000 over 2
             ' units and 30000 over 1 give 20000 and 30000 per unit, so the mean is 70000/3 ≈
-            ' 23333. Min and max are taken over the per-unit values. A row with mat = 0 makes the
-            ' division fail.
+            ' 23333. Min and max are taken over the per-unit values; a row with mat = 0 has none.
             sSQL &= " select a.modelo,min(precio) as minPrecio, max(precio) as maxPrecio,sum(precio*mat) / sum(mat) as precio from"
-            sSQL &= String.Format(" (select modelo, precio / mat as precio,mat from {0}) a,", myTable)
+            sSQL &= String.Format(" (select modelo, precio / nullif(mat,0) as precio,mat from {0}) a,", myTable)
             ' Joining to the top-8 table keeps only those models. Ordering by modelo fixes which
             ' sheet row each model takes.
             sSQL &= String.Format(" {0} b where a.modelo=b.modelo", myTableTop8models)
@@ -234,7 +233,7 @@ Partial Public Class frmSeleccion
             ' The promo price is the weighted mean price minus the weighted mean benefit, both
             ' weighted by mat in the same way as the list price.
             sSQL &= " select a.modelo,(sum(precio*mat) / sum(mat)) - (sum(beneficio*mat) / sum(mat)) as promoPrice,(sum(beneficio*mat) / sum(mat)) as totalAPB, sum(mat) as mat from"
-            sSQL &= String.Format(" (select modelo,	beneficio / mat AS beneficio,precio / mat AS precio,mat  from {0}) a,", myTable)
+            sSQL &= String.Format(" (select modelo,	beneficio / nullif(mat,0) AS beneficio,precio / nullif(mat,0) AS precio,mat  from {0}) a,", myTable)
             sSQL &= String.Format(" {0} b where a.modelo=b.modelo", myTableTop8models)
             sSQL &= " group by a.modelo order by a.modelo"
             Dim ds As DataSet = WebDs.MyReader(sSQL, True, "WEBDS_PASSWORD_PLACEHOLDER", "Table")
@@ -272,8 +271,8 @@ Partial Public Class frmSeleccion
             sSQL &= " (sum(CASH*mat) / sum(mat)) as CASH,(sum(TRADE_IN*mat) / sum(mat)) as TRADE_IN,"
             sSQL &= " (sum(G_FINAN*mat) / sum(mat)) as G_FINAN,(sum(PRODUCT*mat) / sum(mat)) as PRODUCT,"
             sSQL &= " (sum(SERVICE*mat) / sum(mat)) as SERVICE,(sum(DEALER*mat) / sum(mat)) as DEALER from"
-            sSQL &= " (select  modelo, [beneficio]/ mat as beneficio, [CASH]/ mat as CASH, [TRADE_IN]/ mat as TRADE_IN, "
-            sSQL &= String.Format(" [G_FINAN]/ mat as G_FINAN, [PRODUCT]/ mat as PRODUCT, [SERVICE]/ mat as SERVICE, [DEALER]/ mat as DEALER, mat from {0}) a,", myTable)
+            sSQL &= " (select  modelo, [beneficio]/ nullif(mat,0) as beneficio, [CASH]/ nullif(mat,0) as CASH, [TRADE_IN]/ nullif(mat,0) as TRADE_IN, "
+            sSQL &= String.Format(" [G_FINAN]/ nullif(mat,0) as G_FINAN, [PRODUCT]/ nullif(mat,0) as PRODUCT, [SERVICE]/ nullif(mat,0) as SERVICE, [DEALER]/ nullif(mat,0) as DEALER, mat from {0}) a,", myTable)
             sSQL &= String.Format(" {0} b where a.modelo=b.modelo", myTableTop8models)
             sSQL &= " group by a.modelo order by a.modelo"
 
@@ -313,7 +312,7 @@ Partial Public Class frmSeleccion
             Dim sSQL As String = ""
             ' The shopper price subtracts the weighted MSBEST from the weighted list price.
             sSQL &= " select a.modelo,(sum(precio*mat) / sum(mat))- (sum(MSBEST*mat) / sum(mat)) as ShopperPrice, sum(mat) as mat,(sum(MSBEST*mat) / sum(mat)) as MSBEST from"
-            sSQL &= String.Format(" (select modelo, [precio]/ mat as precio, [MSBEST]/ mat as MSBEST, mat  from {0}) a,", myTable)
+            sSQL &= String.Format(" (select modelo, [precio]/ nullif(mat,0) as precio, [MSBEST]/ nullif(mat,0) as MSBEST, mat  from {0}) a,", myTable)
             sSQL &= String.Format(" {0} b where a.modelo=b.modelo", myTableTop8models)
             sSQL &= " group by a.modelo order by a.modelo"
             Dim ds As New DataSet
@@ -348,7 +347,7 @@ Partial Public Class frmSeleccion
             Dim sSQL As String = ""
             ' The unnamed sum(mat) column is returned but never written to the sheet.
             sSQL &= " select a.modelo,(sum(precio*mat) / sum(mat)) as ListPrice,(sum(precio*mat) / sum(mat)) - (sum(beneficio*mat) / sum(mat)) as promoPrice,(sum(precio*mat) / sum(mat))- (sum(MSBEST*mat) / sum(mat)) as ShopperPrice, sum(mat) from"
-            sSQL &= String.Format(" (select modelo, [beneficio]/ mat as beneficio,[precio]/ mat as precio, [MSBEST]/ mat as MSBEST, mat  from {0}) a,", myTable)
+            sSQL &= String.Format(" (select modelo, [beneficio]/ nullif(mat,0) as beneficio,[precio]/ nullif(mat,0) as precio, [MSBEST]/ nullif(mat,0) as MSBEST, mat  from {0}) a,", myTable)
             sSQL &= String.Format(" {0} b where a.modelo=b.modelo", myTableTop8models)
             sSQL &= " group by a.modelo order by a.modelo"
             Dim ds As New DataSet
@@ -457,6 +456,7 @@ Partial Public Class frmSeleccion
             sSQL &= "  from #a) b"
             sSQL &= " group by a.trPrecioAg,"
             sSQL &= modOrderColumnsTotalBasket
+            sSQL &= " order by a.trPrecioAg"
 
             ds = WebDs.MyReader(sSQL, True, "WEBDS_PASSWORD_PLACEHOLDER", "Table")
 

@@ -379,7 +379,7 @@ Partial Public Class frmSeleccion
         Sql = Sql & stHavingCv.Replace("trCVAg=", "")
 
         Sql = Sql & String.Format(" select top 8 modelo into {0} from ", myTableTop8models)
-        Sql = Sql & String.Format(" (select modelo,max(comp)-min(comp) as comp from (SELECT modelo,beneficio/mat AS comp,mat FROM {0}) a group by modelo having sum(mat)>0) a", mytable)
+        Sql = Sql & String.Format(" (select modelo,max(comp)-min(comp) as comp from (SELECT modelo,beneficio/nullif(mat,0) AS comp,mat FROM {0}) a group by modelo having sum(mat)>0) a", mytable)
         Sql = Sql & " order by comp desc"
 
 

@@ -16,9 +16,9 @@ Partial Public Class frmSeleccion
         'inicio
 
         Cursor.Current = Cursors.WaitCursor
-        ' Every exit path re-applies this same rule, so the button's enabled state always follows
-        ' the baskets check.
-        btnGenerarNew.Enabled = Not chkBaskets.Checked
+        ' The button is off while the report is made; every exit path puts it back to follow the
+        ' baskets check.
+        btnGenerarNew.Enabled = False
 
         Declaraciones.UserInfo.NumReg = 0
         Application.DoEvents()
@@ -198,6 +198,7 @@ Partial Public Class frmSeleccion
             frmInformesDev.cargarInformationInCube()
 
         Catch sqlex As SqlClient.SqlException
+            MsgBox(sqlex.Message, MsgBoxStyle.Critical, "360 Analyzer Tool")
         Finally
             ' The wait form is closed on every path, including when loading the cube information
             ' throws.
@@ -297,6 +298,7 @@ Partial Public Class frmSeleccion
             IC.LimpiarPanelMedidasPromo(False)
             CargarInicioCubo(True)
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "360 Analyzer Tool")
         Finally
             Cursor.Current = Cursors.Default
         End Try

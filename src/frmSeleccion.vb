@@ -75,7 +75,7 @@ Partial Public Class frmSeleccion
 
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "360 Analyzer Tool")
         End Try
 
     End Sub
@@ -104,7 +104,7 @@ Partial Public Class frmSeleccion
 
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "360 Analyzer Tool")
         End Try
 
     End Sub
@@ -135,7 +135,7 @@ Partial Public Class frmSeleccion
 
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "360 Analyzer Tool")
         End Try
 
     End Sub
@@ -214,7 +214,7 @@ Partial Public Class frmSeleccion
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "360 Analyzer Tool")
         End Try
     End Sub
 

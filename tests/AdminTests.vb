@@ -138,6 +138,8 @@ Public Class AdminTests
 
     <Fact>
     Public Sub ListPriceGridHasAColumnPerBasketAndSavesOnlyWhenEveryValueIsANumber()
+        ' Twenty more baskets: the names of the columns run well past 500 characters.
+        Sql("INSERT INTO baskets_valor_anual SELECT p, 'trb basket of a longer name ' || g, 1000 + g FROM (VALUES ('ES'), ('FR'), ('GB')) v(p), generate_series(1, 20) g")
         Dim cestas = Consulta("SELECT DISTINCT basket FROM baskets_valor_anual ORDER BY 1")
         Try
             DesdeCestas(Of frmGridListPrice)("List Price",
@@ -149,12 +151,13 @@ Public Class AdminTests
                     v.SetRowCellValue(fila("GB (£)"), "C-SEG", 24100)
                     ' FR has no C-SEG value yet: the grid is refused.
                     Assert.Equal({"Alguno de los valores no son numéricos"}, Mensajes(Sub() Clic(d.btnGuardar)))
+                    Assert.Equal({"24000"}, Consulta("SELECT valor FROM baskets_valor_anual WHERE cod_pais = 'GB' AND basket = 'C-SEG'"))
                     v.SetRowCellValue(fila("FR"), "C-SEG", 25500)
                     Assert.Empty(Mensajes(Sub() Clic(d.btnGuardar)))
                 End Sub)
             Assert.Equal({"FR C-SEG 25500", "GB C-SEG 24100"}, Consulta("SELECT cod_pais || ' ' || basket || ' ' || valor FROM baskets_valor_anual WHERE basket = 'C-SEG' AND cod_pais <> 'ES' ORDER BY 1"))
         Finally
-            Sql("DELETE FROM baskets_valor_anual WHERE cod_pais = 'FR' AND basket = 'C-SEG' UPDATE baskets_valor_anual SET valor = 24000 WHERE cod_pais = 'GB' AND basket = 'C-SEG'")
+            Sql("DELETE FROM baskets_valor_anual WHERE basket LIKE 'trb%' OR cod_pais = 'FR' AND basket = 'C-SEG' UPDATE baskets_valor_anual SET valor = 24000 WHERE cod_pais = 'GB' AND basket = 'C-SEG'")
         End Try
     End Sub
 

@@ -116,7 +116,23 @@ Public Class BasketTests
                 Dim celda = hoja.Cell(4 + modelos.IndexOf(r("modelo").ToString), 6 + meses.IndexOf(CDate(r("fecha")).ToString("yyyy-MM")))
                 Assert.InRange(celda.GetDouble(), CDbl(r("apb")) - 1, CDbl(r("apb")) + 1)
             Next
+            ' The report lists the one basket: its row shows, the rows of the eleven others are hidden.
+            Dim informe = libro.Worksheet("Report")
+            Assert.Equal({False, True, True}, {informe.Row(11).IsHidden, informe.Row(12).IsHidden, informe.Row(22).IsHidden})
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub PricePositionTakesAVersionWithoutRegistrations()
+        Meses({2026, 1}, {2026, 6})
+        ' A version of the IBIZA that registered no car in March 2026.
+        WebDs.MyReader("SELECT * INTO #p FROM vista_producto_seg_id WHERE pais = 'ES' AND id = 101 UPDATE #p SET id = 9901, version = 'trb none' INSERT INTO vista_producto_seg_id SELECT * FROM #p " &
+                       "SELECT * INTO #m FROM vista_promociones WHERE pais = 'ES' AND id = 101 AND fecha = '20260301' UPDATE #m SET id = 9901, version = 'trb none', mat = 0 INSERT INTO vista_promociones SELECT * FROM #m", False, "", "Table")
+        Try
+            Unico(Pedir("Price position", "Price position Excel", Basket1), "ES-SEAT-IBIZA-Small cars \(B-SEG\)", "The report has been saved in:")
+        Finally
+            WebDs.MyReader("DELETE FROM vista_promociones WHERE id = 9901 DELETE FROM vista_producto_seg_id WHERE id = 9901", False, "", "Table")
+        End Try
     End Sub
 
     ''' <summary>The text that compares a brand's (or the basket's) APB with SEAT's, as the slide gives it.</summary>
@@ -137,6 +153,14 @@ Public Class BasketTests
                       "Average Promo benefit (€)", "Small cars (B-SEG) average promotion benefit", "Difference to SEAT",
                       String.Join("|", ConSeat("Ø BKT", cesta, apb("SEAT"), anual), ConSeat("SKO", apb("SKODA"), apb("SEAT"), anual), ConSeat("VW", apb("VOLKSWAGEN"), apb("SEAT"), anual)), "picture"},
                      Diapositiva(pptx))
+        ' Without the basket's annual value the differences are given with no percentage.
+        WebDs.MyReader("UPDATE baskets_valor_anual SET basket = 'trb B-SEG' WHERE cod_pais = 'ES' AND basket = 'B-SEG'", False, "", "Table")
+        Try
+            pptx = Unico(Pedir("Avg. promo benefit", "Avg. promo benefit PPTX", Basket1), "ES-SEAT-IBIZA-Small cars \(B-SEG\)-AvgPromoBenefit", "The presentation has been saved in:")
+        Finally
+            WebDs.MyReader("UPDATE baskets_valor_anual SET basket = 'B-SEG' WHERE basket = 'trb B-SEG'", False, "", "Table")
+        End Try
+        Assert.Equal(String.Join("|", ConSeat("Ø BKT", cesta, apb("SEAT"), Double.PositiveInfinity), ConSeat("SKO", apb("SKODA"), apb("SEAT"), Double.PositiveInfinity), ConSeat("VW", apb("VOLKSWAGEN"), apb("SEAT"), Double.PositiveInfinity)), Diapositiva(pptx)(7))
     End Sub
 
     <Fact>

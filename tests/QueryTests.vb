@@ -150,13 +150,16 @@ Public Class QueryTests
                           d.txtConsulta.Text = ""
                           Assert.Equal({"You must enter a query name"}, al(d.btnAddConsulta))
                           d.lstConsultas.SetSelected(0, True)
-                          Dim pregunta = "A query with the same name already exists in the same folder, " & vbCrLf & "do you want to update the query?"
-                          Assert.Equal({pregunta}, Mensajes(Sub() Clic(d.btnAddConsulta), DialogResult.No))
+                          ' Without the time selection the saved query is kept: nothing is asked or replaced.
+                          Assert.Equal({"A selection time is missing"}, Mensajes(Sub() Clic(d.btnAddConsulta), DialogResult.Yes))
                           Assert.Equal({""}, Consulta("SELECT coalesce(anodesde, '') FROM usrconsultas WHERE carpeta = 'trb a'"))
                           Elegir(f.Dev_LstAñoDesde, "2025")
                           Elegir(f.Dev_LstMesDesde, GetMesName(11))
                           Elegir(f.Dev_LstAñoHasta, "2026")
                           Elegir(f.Dev_LstMesHasta, GetMesName(2))
+                          Dim pregunta = "A query with the same name already exists in the same folder, " & vbCrLf & "do you want to update the query?"
+                          Assert.Equal({pregunta}, Mensajes(Sub() Clic(d.btnAddConsulta), DialogResult.No))
+                          Assert.Equal({""}, Consulta("SELECT coalesce(anodesde, '') FROM usrconsultas WHERE carpeta = 'trb a'"))
                           Assert.Equal({pregunta, "Query save correctly"}, Mensajes(Sub() Clic(d.btnAddConsulta), DialogResult.Yes))
                       End Sub)
             Assert.Equal({"trb a/trb q"}, Guardadas())

@@ -43,6 +43,20 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub GenerateCannotBePressedAgainWhileTheQueryRuns()
+        Dim f = Ventana(), activo As Boolean? = Nothing
+        Dim mirar As System.ComponentModel.DoWorkEventHandler = Sub() activo = f.btnGenerarNew.Enabled
+        AddHandler f.BgW2.DoWork, mirar
+        Try
+            Generar()
+        Finally
+            RemoveHandler f.BgW2.DoWork, mirar
+        End Try
+        Assert.False(activo)
+        Assert.True(f.btnGenerarNew.Enabled)
+    End Sub
+
+    <Fact>
     Public Sub GenerateRefusesAnIncompleteSelection()
         Dim f = Ventana()
         Pulsar(f, "Clear")

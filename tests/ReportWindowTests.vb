@@ -368,6 +368,23 @@ Public Class ReportWindowTests
         Assert.Contains("Subject: 360 Report", texto)
         Assert.Contains("filename=""" & Path.GetFileName(f) & """", texto)
         Assert.Contains(Convert.ToBase64String(File.ReadAllBytes(f)), texto)
+        ' A mail client that cannot take the message: the user is told.
+        Dim outbox = MSMAPI.MAPIMessages.OutboxFolder, aparte = outbox & ".trb"
+        Directory.Move(outbox, aparte)
+        File.WriteAllText(outbox, "")
+        Try
+            Assert.Single(ConFichero("Excel", Fichero("mail.xlsx")))
+        Finally
+            File.Delete(outbox)
+            Directory.Move(aparte, outbox)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnErrorInAnEventOfTheWindowIsShown()
+        ReportTests.Generar()
+        ' What WinForms does with an exception that a window's event handler throws.
+        Assert.Equal({"trb error"}, Mensajes(Sub() Application.OnThreadException(New InvalidOperationException("trb error"))))
     End Sub
 
 #End Region

@@ -29,6 +29,16 @@ Public Class SelectionTests
         Assert.Equal("20251101", VarConsultas.FechaDesdeFormat2)
         Assert.Equal("20260228", VarConsultas.FechaHastaFormat2)
         Assert.Equal("02", NumeroDesdeMes(GetMesName(2)))
+        ' Data from 15 March to 10 December of one year: the months run from March to December.
+        Dim campo = Function(n As String) GetType(frmSeleccion).GetField(n, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        campo("fInicio").SetValue(f, New Date(2026, 3, 15))
+        campo("fFin").SetValue(f, New Date(2026, 12, 10))
+        Try
+            Elegir(f.Dev_LstAñoHasta, "2026")
+            Assert.Equal(Enumerable.Range(3, 10).Select(Function(m) GetMesName(m)), Elementos(f.Dev_LstMesHasta))
+        Finally
+            Pulsar(f, "Clear")
+        End Try
     End Sub
 
     <Fact>
