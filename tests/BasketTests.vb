@@ -149,9 +149,11 @@ Public Class BasketTests
         Dim apb = filas.ToDictionary(Function(r) r("marca").ToString, Function(r) Math.Round(CDbl(r("apb")), MidpointRounding.AwayFromZero))
         Dim cesta = Math.Round(filas.Sum(Function(r) CDbl(r("apb")) * CDbl(r("m"))) / filas.Sum(Function(r) CDbl(r("m"))), MidpointRounding.AwayFromZero)
         Dim anual = CDbl(Consulta("SELECT valor FROM baskets_valor_anual WHERE cod_pais = 'ES' AND basket = 'B-SEG'")(0))
+        ' The slide's lines for the basket, SKODA and VOLKSWAGEN against SEAT, with that annual value.
+        Dim diferencias = Function(valor As Double) String.Join("|", ConSeat("Ø BKT", cesta, apb("SEAT"), valor), ConSeat("SKO", apb("SKODA"), apb("SEAT"), valor), ConSeat("VW", apb("VOLKSWAGEN"), apb("SEAT"), valor))
         Assert.Equal({"ES – June  2026", "REGULAR PROMOTION REPORT / Prepared by VV-2 / June  2026", "All trims Average Promo benefit (€)", "APB(€)",
                       "Average Promo benefit (€)", "Small cars (B-SEG) average promotion benefit", "Difference to SEAT",
-                      String.Join("|", ConSeat("Ø BKT", cesta, apb("SEAT"), anual), ConSeat("SKO", apb("SKODA"), apb("SEAT"), anual), ConSeat("VW", apb("VOLKSWAGEN"), apb("SEAT"), anual)), "picture"},
+                      diferencias(anual), "picture"},
                      Diapositiva(pptx))
         ' Without the basket's annual value the differences are given with no percentage.
         WebDs.MyReader("UPDATE baskets_valor_anual SET basket = 'trb B-SEG' WHERE cod_pais = 'ES' AND basket = 'B-SEG'", False, "", "Table")
@@ -160,7 +162,7 @@ Public Class BasketTests
         Finally
             WebDs.MyReader("UPDATE baskets_valor_anual SET basket = 'B-SEG' WHERE basket = 'trb B-SEG'", False, "", "Table")
         End Try
-        Assert.Equal(String.Join("|", ConSeat("Ø BKT", cesta, apb("SEAT"), Double.PositiveInfinity), ConSeat("SKO", apb("SKODA"), apb("SEAT"), Double.PositiveInfinity), ConSeat("VW", apb("VOLKSWAGEN"), apb("SEAT"), Double.PositiveInfinity)), Diapositiva(pptx)(7))
+        Assert.Equal(diferencias(Double.PositiveInfinity), Diapositiva(pptx)(7))
     End Sub
 
     <Fact>
