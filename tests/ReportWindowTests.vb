@@ -3,8 +3,8 @@ Imports AnalyzingPromotions
 Imports DevExpress.XtraPivotGrid
 Imports ChartFX.WinForms
 
-''' <summary>The Reports window on a generated report: its pivot operations, saved cubes and options (issue 7),
-''' exports and mail (issue 8), and charts (issue 9).</summary>
+''' <summary>The Reports window on a generated report: its pivot operations, saved cubes and options,
+''' exports and mail, and charts.</summary>
 Public Class ReportWindowTests
 
     Private Shared ReadOnly Property Informes As frmInformesDev
@@ -69,7 +69,7 @@ Public Class ReportWindowTests
         Return Convert.ToString(pg.Cells.GetCellInfo(0, fila).GetFieldValue(pg.Fields("pais")))
     End Function
 
-#Region "Issue 7: pivot operations, saved cubes, options"
+#Region "Pivot operations, saved cubes, options"
 
     <Fact>
     Public Sub RotateSwapsRowsAndColumnsKeepingTheCells()
@@ -238,7 +238,7 @@ Public Class ReportWindowTests
 
 #End Region
 
-#Region "Issue 8: exports and mail"
+#Region "Exports and mail"
 
     ''' <summary>The texts and numbers of a workbook's first sheet, read with ClosedXML (xlsx) or NPOI (xls).</summary>
     Private Shared Function Hoja(fichero As String) As List(Of Object)
@@ -389,7 +389,7 @@ Public Class ReportWindowTests
 
 #End Region
 
-#Region "Issue 9: charts"
+#Region "Charts"
 
     <Fact>
     Public Sub ChartShowsThePivotCellsAsSeriesOfRowsOrColumns()
