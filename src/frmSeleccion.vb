@@ -18,7 +18,7 @@ Partial Public Class frmSeleccion
         strSQL += " "
         strSQL += "SELECT CONF_CODIGO FROM [promosim_zaltemex].[dbo].[Configuracion],(SELECT dimmed FROM [dbo].[usrAccessPromos] where IdUser='" & Replace(UserInfo.IdUser, "'", "''") & "') ap  where ap.dimmed=[promosim_zaltemex].[dbo].[Configuracion].CONF_CODIGO and CONF_TIPO_DATO='Tipo_Promocion' and CONF_CODIGO not in ('MARFIX','MARVAR','MSDSC','MSBEST','NOPRO','DEMO','TEST') order by CONF_ORDEN"
         Dim ds As New System.Data.DataSet
-        ds = WebDs.MyReader(strSQL.ToString, True, "SERVICE_KEY_PLACEHOLDER", "Table")
+        ds = WebDs.MyReader(strSQL, True, "SERVICE_KEY_PLACEHOLDER", "Table")
 
         With Dev_LstPromociones
             .Items.Clear
@@ -148,7 +148,7 @@ Partial Public Class frmSeleccion
             strSQL += "order by cod_pais "
 
             Dim ds As New System.Data.DataSet
-            ds = WebDs.MyReader(strSQL.ToString, True, "SERVICE_KEY_PLACEHOLDER", "Table")
+            ds = WebDs.MyReader(strSQL, True, "SERVICE_KEY_PLACEHOLDER", "Table")
 
             If ds.Tables("Table").Rows.Count > 0 Then
 
@@ -198,7 +198,7 @@ Partial Public Class frmSeleccion
                 strSQL += "order by 1"
 
                 Dim ds1 As New System.Data.DataSet
-                ds1 = WebDs.MyReader(strSQL.ToString, True, "SERVICE_KEY_PLACEHOLDER", "Table")
+                ds1 = WebDs.MyReader(strSQL, True, "SERVICE_KEY_PLACEHOLDER", "Table")
 
                 With Dev_LstMarca
                     .Items.Clear
