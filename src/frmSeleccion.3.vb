@@ -382,10 +382,7 @@ Partial Public Class frmSeleccion
             Select2 = Select2 & " AND ID_BASKET=" & "'" & Replace(datosBaskets(3), "'", "''") & "'"
         End If
 
-        Dim listCC As DataSet
-        listCC = WebDs.MyReader(Select2, True, "WEBDS_KEY_PLACEHOLDER", "Table")
-
-        Return listCC
+        Return WebDs.MyReader(Select2, True, "WEBDS_KEY_PLACEHOLDER", "Table")
     End Function
 
     ''' <summary>
