@@ -305,7 +305,7 @@ Partial Public Class frmSeleccion
                             PerformStep("Downloading data...")
                             Cursor.Current = Cursors.WaitCursor
 
-                            frmConsultas.CargarConsulta(CarpetaTAG.ToString, ConsultaTAG.ToString, False, 0, 0)
+                            frmConsultas.CargarConsulta(CarpetaTAG, ConsultaTAG, False, 0, 0)
                             mostrarTodas = Convert.ToBoolean(UserInfo.consulta.SHOWALL)
 
                             PerformStep("Downloading data...")
