@@ -56,7 +56,7 @@ Partial Public Class frmSeleccion
             Dim strQuery As String = ""
             Dim strings(2) As String
 
-            Call ContruirStringsFechas("type of promotion", VarConsultas.FechaHastaFormat2, strings)
+            Call ConstruirStringsFechas("type of promotion", VarConsultas.FechaHastaFormat2, strings)
 
 
             Dim y As Integer
@@ -156,7 +156,7 @@ Partial Public Class frmSeleccion
             Dim strings(1) As String
 
 
-            Call ContruirStringsFechas("mes y quarter para tabla", VarConsultas.FechaHastaFormat2, strings)
+            Call ConstruirStringsFechas("mes y quarter para tabla", VarConsultas.FechaHastaFormat2, strings)
 
 
             For y As Integer = 0 To UBound(dataBaskets, 2)
@@ -232,7 +232,7 @@ Partial Public Class frmSeleccion
             Dim strings(2) As String
 
 
-            Call ContruirStringsFechas("datos mes", VarConsultas.FechaHastaFormat2, strings)
+            Call ConstruirStringsFechas("datos mes", VarConsultas.FechaHastaFormat2, strings)
 
             For y As Integer = 0 To UBound(dataBaskets, 2)
 
@@ -314,7 +314,7 @@ Partial Public Class frmSeleccion
     ''' strings(0) one column per period (the Total APB per car weighted by cars); for "datos mes"
     ''' strings(2) is the comma list of the months' names over those columns.
     ''' </summary>
-    Private Sub ContruirStringsFechas(ByVal tipo As String, ByVal fechaHasta As String, ByVal strings() As String)
+    Private Sub ConstruirStringsFechas(ByVal tipo As String, ByVal fechaHasta As String, ByVal strings() As String)
         Dim inv As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
         Dim hasta As Date = Date.ParseExact(fechaHasta, "yyyyMMdd", inv)
         hasta = New Date(hasta.Year, hasta.Month, 1)
