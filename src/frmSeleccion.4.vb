@@ -269,9 +269,9 @@ Partial Public Class frmSeleccion
                     sheet.Cells(2, i).Value = ds.Tables("Table").Columns(i).ToString
                 Next
 
-                Dim strBrandPlatfrom() As String = strings(2).Split(","c)
-                For i As Integer = 0 To UBound(strBrandPlatfrom)
-                    sheet.Cells(1, 5 + (i)).Value = strBrandPlatfrom(i)
+                Dim strMeses() As String = strings(2).Split(","c)
+                For i As Integer = 0 To UBound(strMeses)
+                    sheet.Cells(1, 5 + (i)).Value = strMeses(i)
                 Next
 
                 For i As Integer = 0 To ds.Tables("Table").Rows.Count - 1
