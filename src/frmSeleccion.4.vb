@@ -363,7 +363,7 @@ Partial Public Class frmSeleccion
                 beginDate = CDate(ds.Tables("Table").Rows(i).Item("beginDate").ToString)
                 endDate = CDate(ds.Tables("Table").Rows(i).Item("endDate").ToString)
                 workSheetEstudio.Cells(25, 2).Value = MesDesdeNumero(CInt(ds.Tables("Table").Rows(i).Item("numMonth").ToString))
-                If datosBaskets(0).ToString = "GB" Then
+                If datosBaskets(0) = "GB" Then
                     workSheetEstudio.Cells(26, 2).Value = "MARKET / £  "
                 Else
                     workSheetEstudio.Cells(26, 2).Value = "MARKET / €  "
