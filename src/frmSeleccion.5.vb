@@ -158,12 +158,12 @@ Partial Public Class frmSeleccion
             Next
 
             ' Substring(0, 3) needs a month name of at least three characters.
-            worksheet.Cells(27, 2).Value = String.Format("'{0} {1}", GetMesName(VarConsultas.FechaDesdeFormat.Month).ToString.Substring(0, 3), VarConsultas.FechaDesdeFormat.Year)
-            worksheet.Cells(27, 3).Value = String.Format("'{0} {1}", GetMesName(VarConsultas.FechaHastaFormat.Month).ToString.Substring(0, 3), VarConsultas.FechaHastaFormat.Year)
+            worksheet.Cells(27, 2).Value = String.Format("'{0} {1}", GetMesName(VarConsultas.FechaDesdeFormat.Month).Substring(0, 3), VarConsultas.FechaDesdeFormat.Year)
+            worksheet.Cells(27, 3).Value = String.Format("'{0} {1}", GetMesName(VarConsultas.FechaHastaFormat.Month).Substring(0, 3), VarConsultas.FechaHastaFormat.Year)
             ' The last two characters are read as the month number, so a value ending in "07"
             ' gives month 7. Only the month name is printed. A value shorter than two characters,
             ' or not numeric, throws.
-            worksheet.Cells(23, 1).Value = String.Format("'Last Update of registrations:  {0}", GetMesName(CInt(UserInfo.Euro5_FechaHastaAvailable.ToString.Substring(UserInfo.Euro5_FechaHastaAvailable.ToString.Length - 2, 2))))
+            worksheet.Cells(23, 1).Value = String.Format("'Last Update of registrations:  {0}", GetMesName(CInt(UserInfo.Euro5_FechaHastaAvailable.Substring(UserInfo.Euro5_FechaHastaAvailable.Length - 2, 2))))
             worksheet.Cells(24, 1).Value = String.Format("'Report issued on:  {0}", Now.Date.ToString("yyyy-MM-dd"))
 
         Catch ex As Exception
@@ -412,8 +412,8 @@ Partial Public Class frmSeleccion
 
             ' Quotes are doubled so the country and basket values stay inside the string literals
             ' in the class queries.
-            Dim codPais As String = CStr(o_interval.Cod_Pais).Replace("'", "''")
-            Dim idBasket As String = CStr(o_interval.Id_Basket).Replace("'", "''")
+            Dim codPais As String = o_interval.Cod_Pais.Replace("'", "''")
+            Dim idBasket As String = o_interval.Id_Basket.Replace("'", "''")
 
             sSQL = "select b.trPrecioAg, "
             sSQL &= modOrderColumns
@@ -464,9 +464,9 @@ Partial Public Class frmSeleccion
             ' last column (totalBasket) always goes to column 10, whatever the number of models.
             For k As Integer = 1 To ds.Tables("Table").Columns.Count - 1
                 If k = ds.Tables("Table").Columns.Count - 1 Then
-                    worksheet.Cells(0, 10).Value = ds.Tables("Table").Columns(k).ColumnName.ToString
+                    worksheet.Cells(0, 10).Value = ds.Tables("Table").Columns(k).ColumnName
                 Else
-                    worksheet.Cells(0, k).Value = ds.Tables("Table").Columns(k).ColumnName.ToString
+                    worksheet.Cells(0, k).Value = ds.Tables("Table").Columns(k).ColumnName
                 End If
             Next
 
