@@ -183,7 +183,7 @@ Partial Public Class frmSeleccion
         Loop
 
         For n = 0 To meses.Count - 1
-            lista.Items.Add(meses(n).ToString)
+            lista.Items.Add(meses(n))
         Next
 
         lista.SetSelected(0, False)
