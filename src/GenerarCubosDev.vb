@@ -594,7 +594,7 @@ Partial Public Module GenerarCubosDev
 
     ''' <summary>
     ''' The benefit measures of the cube as sums weighted by the registrations (SUM(amount per car *
-    ''' MAT), as PruebasAutoDeal and ConstruirSqlExcel_PricePisition compute beneficio and the
+    ''' MAT), as PruebasAutoDeal and ConstruirSqlExcel_PricePosition compute beneficio and the
     ''' groups), each named as its measure and ending in ",": the benefit of the sixteen types for
     ''' Total APB, Total APB% and Effort, the brand, dealer and taxes parts, the benefit without taxes,
     ''' the other contributions, brand plus dealer, the seven groups and each chosen type (and its _B,

@@ -77,7 +77,7 @@ Partial Public Class frmSeleccion
     ''' The price position workbook of the chosen baskets over the selected months: builds the master
     ''' tables (the basket's versions with price, benefits, price and HP ranges; the top 8 models), fills
     ''' a copy of the template (cover, charts #1 to #6, HP and trim volumes) and saves it under My
-    ''' Documents. Without price ranges ConstruirSqlExcel_PricePisition has told the user already.
+    ''' Documents. Without price ranges ConstruirSqlExcel_PricePosition has told the user already.
     ''' </summary>
     Private Sub GenerarExcel_PricePosition()
         If Not FechasElegidas() Then Exit Sub

@@ -233,7 +233,7 @@ Partial Public Class frmSeleccion
             Select Case tipo
                 Case "Report"
                     Sql.Append(ConstruirTablaID_Baskets(tipo))
-                    SqlGraph.Append(ConstruirSqlExcel_PricePisition(mytable1, mytable2))
+                    SqlGraph.Append(ConstruirSqlExcel_PricePosition(mytable1, mytable2))
                 Case "Promotional Activity"
                     Sql.Append(ConstruirTablaID_Baskets(tipo))
                     Sql.Append(ConstruirTablaOrden_Baskets(tipo, mytable3))

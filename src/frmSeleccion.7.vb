@@ -169,7 +169,7 @@ Partial Public Class frmSeleccion
         ConstruirSqlExcel_PromotionalActivity = Result
 
     End Function
-    Private Function ConstruirSqlExcel_PricePisition(ByVal mytable As String, ByVal myTableTop8models As String) As String
+    Private Function ConstruirSqlExcel_PricePosition(ByVal mytable As String, ByVal myTableTop8models As String) As String
 
         Dim Result As String = ""
         Dim Sql As String = ""
@@ -386,7 +386,7 @@ Partial Public Class frmSeleccion
         Result = Sql
 
 isoil:
-        ConstruirSqlExcel_PricePisition = Result
+        ConstruirSqlExcel_PricePosition = Result
 
     End Function
 
