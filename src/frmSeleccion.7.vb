@@ -322,7 +322,7 @@ Partial Public Class frmSeleccion
         If stHaving = "" Then
             MsgBox("No sections of Price", MsgBoxStyle.Exclamation, "360 Analyzer Tool")
             Result = ""
-            GoTo isoil
+            GoTo Salida
         End If
         Sql = Sql & stHaving & ","
 
@@ -331,7 +331,7 @@ Partial Public Class frmSeleccion
         If stHavingCv = "" Then
             MsgBox("No sections of CV", MsgBoxStyle.Exclamation, "360 Analyzer Tool")
             Result = ""
-            GoTo isoil
+            GoTo Salida
         End If
         Sql = Sql & stHavingCv & ","
 
@@ -385,7 +385,7 @@ Partial Public Class frmSeleccion
 
         Result = Sql
 
-isoil:
+Salida:
         ConstruirSqlExcel_PricePosition = Result
 
     End Function
