@@ -49,9 +49,9 @@ Partial Public Class frmSeleccion
 
             For NumCols As Integer = 1 To ds.Tables("Table").Columns.Count - 1
                 If NumCols = ds.Tables("Table").Columns.Count - 1 Then
-                    worksheet.Cells(2, 11).Value = ds.Tables("Table").Columns.Item(NumCols).ColumnName.ToString
+                    worksheet.Cells(2, 11).Value = ds.Tables("Table").Columns.Item(NumCols).ColumnName
                 Else
-                    worksheet.Cells(2, NumCols).Value = ds.Tables("Table").Columns.Item(NumCols).ColumnName.ToString
+                    worksheet.Cells(2, NumCols).Value = ds.Tables("Table").Columns.Item(NumCols).ColumnName
                 End If
             Next
 
@@ -207,7 +207,7 @@ Partial Public Class frmSeleccion
                 End If
             Next
             For contador As Integer = 1 To 11
-                worksheet.Cells(cont, contador).Formula = worksheet.Cells(cont, contador).Formula.ToString().Replace("#¡REF!;", "")
+                worksheet.Cells(cont, contador).Formula = worksheet.Cells(cont, contador).Formula.Replace("#¡REF!;", "")
             Next
 
             For NumCols As Integer = NumCol - 1 To 10
@@ -271,7 +271,7 @@ Partial Public Class frmSeleccion
 
     ''' <summary>The name of a master table of this user: nombre_IdUser (letters, digits and _ only).</summary>
     Private Function NombreTablaMaestra(ByVal nombre As String) As String
-        Return nombre & "_" & System.Text.RegularExpressions.Regex.Replace(CStr(UserInfo.IdUser), "\W", "")
+        Return nombre & "_" & System.Text.RegularExpressions.Regex.Replace(UserInfo.IdUser, "\W", "")
     End Function
 
     ''' <summary>True when the from and to months are chosen (ComprobarFechas has read them into VarConsultas); else tells the user.</summary>
@@ -376,7 +376,7 @@ Partial Public Class frmSeleccion
         If Not mytableMarcaOrden = "" Then
             Sql += String.Format(" IF OBJECT_ID('{0}', 'U') IS NOT NULL DROP TABLE {0}", mytableMarcaOrden)
         End If
-        WebDs.MyReader(Sql.ToString, False, "YOUR_SERVICE_KEY", "")
+        WebDs.MyReader(Sql, False, "YOUR_SERVICE_KEY", "")
     End Sub
 
 End Class

@@ -417,7 +417,7 @@ Salida:
         Dim retvetData(3) As String
         Dim myArray() As String = Split(datos, "***")
         For i As Integer = 0 To myArray.GetLength(0) - 1
-            retvetData(i) = myArray(i).ToString
+            retvetData(i) = myArray(i)
         Next
         With o_interval
             .Cod_Pais = myArray(0)

@@ -147,7 +147,7 @@ Partial Public Class frmSeleccion
         IdPest += 1
         PestañaNombre &= IdPest
         'Crear pestaña añadir pivot y mostrar informe
-        DevTab = New DevExpress.XtraTab.XtraTabPage With {.Text = PestañaNombre.ToString()}
+        DevTab = New DevExpress.XtraTab.XtraTabPage With {.Text = PestañaNombre}
         With frmInformesDev
             .Show()
 
@@ -323,7 +323,7 @@ Partial Public Class frmSeleccion
             Dim arrPromos() As String = varPromos.Split(","c)
             For i As Integer = 0 To UBound(arrPromos)
                 ' Quotes are stripped from each entry, so 'A','B' moves A and B.
-                IC.MoverMedida(arrPromos(i).ToString().Replace("'", ""))
+                IC.MoverMedida(arrPromos(i).Replace("'", ""))
             Next
         Else
             IC.LimpiarPanelMedidasPromo(True)

@@ -39,11 +39,11 @@ Partial Public Class frmSeleccion
         End If
 
         Dim query As String = "SELECT distinct b.COD_PAIS,b.ID_BASKET,b.MARCA,b.MODELO,b.BASKET FROM BASKETS_DEF b,usrEmpresasBasketsUsuarios e,usrMercados m,BASKETS_MOD mod where b.MARCA=e.MARCA_BASKET and m.Mercados= b.COD_PAIS and m.IdUser =e.IdUser AND b.COD_PAIS=mod.COD_PAIS and b.ID_BASKET=mod.ID_BASKET"
-        Dim idUserSql As String = Replace(CStr(UserInfo.IdUser), "'", "''")
-        Dim empresaSql As String = Replace(CStr(UserInfo.Empresa), "'", "''")
+        Dim idUserSql As String = Replace(UserInfo.IdUser, "'", "''")
+        Dim empresaSql As String = Replace(UserInfo.Empresa, "'", "''")
         query += $" and  m.IdUser='{idUserSql}' and e.Empresa='{empresaSql}' order by 1,3,4,5"
         Dim DS As New DataSet
-        DS = WebDs.MyReader(query.ToString, True, "<password>", "Table")
+        DS = WebDs.MyReader(query, True, "<password>", "Table")
         If DS.Tables("Table").Rows.Count > 0 And UserInfo.accessBasketsAdmin Then
             Dim boton_static As New BarStaticItem()
             With boton_static
