@@ -21,7 +21,7 @@ Public Class frmGridListPrice
         Sqls = Sqls + " EXECUTE sp_executesql @SQLString"
 
         Dim DSGrid As New DataSet
-        DSGrid = WebDs.MyReader(Sqls.ToString, True, "Pd37Gs5h", "Table")
+        DSGrid = WebDs.MyReader(Sqls, True, "Pd37Gs5h", "Table")
         GridControl1.DataSource = DSGrid.Tables(0)
         GridView1.Columns(0).OptionsColumn.AllowEdit = False
         GridControl1.Visible = True
@@ -43,7 +43,7 @@ Public Class frmGridListPrice
 
             Dim Sqls As String = "select distinct basket from BASKETS_VALOR_ANUAL"
             Dim DSGrid As New DataSet
-            DSGrid = WebDs.MyReader(Sqls.ToString, True, "Pd37Gs5h", "Table")
+            DSGrid = WebDs.MyReader(Sqls, True, "Pd37Gs5h", "Table")
 
             Dim uRows As Integer = GridView1.DataRowCount - 1
             Dim uColumns As Integer = DSGrid.Tables("Table").Rows.Count - 1
@@ -63,8 +63,8 @@ Public Class frmGridListPrice
                     End If
                 Next
             Next
-            If Sql.ToString <> "" Then
-                WebDs.MyReader(Sql.ToString, False, "Pd37Gs5h", "")
+            If Sql <> "" Then
+                WebDs.MyReader(Sql, False, "Pd37Gs5h", "")
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
