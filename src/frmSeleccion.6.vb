@@ -295,7 +295,6 @@ Partial Public Class frmSeleccion
     Private Function ConstruirTablaOrden_Baskets(TIPO As String, mytableMarcaOrden As String) As String
         Dim sql1 As New System.Text.StringBuilder
         Dim sql As New System.Text.StringBuilder
-        Dim result As String = ""
 
         sql1.AppendLine(String.Format("Select distinct replace([MARCA],'''','') as MARCA from Vista_Baskets where "))
         If Not datosBaskets(0) = Nothing Then sql1.AppendLine(String.Format(" COD_PAIS_BASKET='{0}' AND", Replace(datosBaskets(0), "'", "''")))
@@ -363,9 +362,7 @@ Partial Public Class frmSeleccion
             sql.AppendLine(String.Format("insert into {1} values('{0}',{2})", "SKODA", mytableMarcaOrden, 98))
         End If
 
-        result = sql.ToString
-
-        Return result
+        Return sql.ToString
     End Function
 
     Private Sub BorrarTablaMaestra(mytable As String, myTableTop8models As String, mytableMarcaOrden As String)

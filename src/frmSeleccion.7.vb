@@ -3,7 +3,6 @@ Partial Public Class frmSeleccion
 
     Private Function ConstruirSqlExcel_PromotionalActivity(ByVal mytablePROMObasket As String, ByVal mytableModelosBasket As String, ByVal mytableMarcaOrden As String) As String
 
-        Dim Result As String = ""
         Dim Sql As String = ""
         Dim MyDs As DataSet
 
@@ -164,9 +163,7 @@ Partial Public Class frmSeleccion
         Sql = Sql & " ) a"
         Sql = Sql & " WHERE RowNum <= 7"
 
-        Result = Sql
-
-        ConstruirSqlExcel_PromotionalActivity = Result
+        Return Sql
 
     End Function
     Private Function ConstruirSqlExcel_PricePosition(ByVal mytable As String, ByVal myTableTop8models As String) As String
