@@ -9,12 +9,12 @@ Public Class frmPublicidad
     Private Sub frmPublicidad_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim web As String = WebDs.Url
-        Dim lwebparams As String() = web.Split("/"c)
-        Dim lparameEntity As String = lwebparams(2)
+        Dim partesUrl As String() = web.Split("/"c)
+        Dim servidor As String = partesUrl(2)
         ' Callers must set pais and id_Promocion before the form loads.
-        Dim slpanificacion As String = "http://" & lparameEntity & "/CMT/AnalyzingProm.aspx?Pais=" & pais & "&IdPro=" & id_Promocion
+        Dim urlCmt As String = "http://" & servidor & "/CMT/AnalyzingProm.aspx?Pais=" & pais & "&IdPro=" & id_Promocion
 
-        webBrw.Navigate(slpanificacion)
+        webBrw.Navigate(urlCmt)
 
     End Sub
 
