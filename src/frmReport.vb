@@ -15,7 +15,7 @@ Partial Public Class frmReport
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Sub BarBtnExportar_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarBtnExportar.ItemClick
-        Dim rutaImg = ""
+        Dim rutaLibro = ""
         Dim cultureAct As CultureInfo = CurrentThread.CurrentCulture
         ' Excel interop calls run under en-US so formatting does not depend on the user's locale.
         ' The caller's culture is captured above and restored in Finally on every path.
@@ -44,8 +44,8 @@ Partial Public Class frmReport
         filaBONUS = 0
         filaNOPRO = 0
         filaSUMA = 0
-        Dim wb As Microsoft.Office.Interop.Excel.Application = Nothing
-        Dim oBooks As Microsoft.Office.Interop.Excel.Workbook = Nothing
+        Dim xlApp As Microsoft.Office.Interop.Excel.Application = Nothing
+        Dim xlBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
         Try
             Cursor.Current = Cursors.WaitCursor
 
@@ -142,13 +142,13 @@ Partial Public Class frmReport
             filaSUMA = fila + 1
             ' This late-bound ProgID call starts a new Excel instance. If Excel cannot be started,
             ' control passes to the Catch block.
-            wb = CreateObject("Excel.Application")
-            oBooks = wb.Workbooks.Add
+            xlApp = CreateObject("Excel.Application")
+            xlBook = xlApp.Workbooks.Add
             ' Stops Excel prompts from blocking the automation calls that follow.
-            wb.DisplayAlerts = False
+            xlApp.DisplayAlerts = False
             ' Declared as Object, so member calls such as cells are resolved at run time.
             Dim xlSheet As Object
-            xlSheet = oBooks.Sheets(1)
+            xlSheet = xlBook.Sheets(1)
             ' Narrows column A to a margin; the labels go in column B.
             xlSheet.Columns("A:A").ColumnWidth = 4
             If grpTitMarfix.Visible = True Then
@@ -250,51 +250,51 @@ Partial Public Class frmReport
             ' A hidden panel leaves its column empty instead of shifting the later panels left.
             Dim k As Integer = 3
             If DV1.Visible = True Then
-                PintarControl(oBooks, DV1, k)
+                PintarControl(xlBook, DV1, k)
             End If
             If DV2.Visible = True Then
                 k = 4
-                PintarControl(oBooks, DV2, k)
+                PintarControl(xlBook, DV2, k)
             End If
             If DV3.Visible = True Then
                 k = 5
-                PintarControl(oBooks, DV3, k)
+                PintarControl(xlBook, DV3, k)
             End If
             If DV4.Visible = True Then
                 k = 6
-                PintarControl(oBooks, DV4, k)
+                PintarControl(xlBook, DV4, k)
             End If
             If DV5.Visible = True Then
                 k = 7
-                PintarControl(oBooks, DV5, k)
+                PintarControl(xlBook, DV5, k)
             End If
             If DV6.Visible = True Then
                 k = 8
-                PintarControl(oBooks, DV6, k)
+                PintarControl(xlBook, DV6, k)
             End If
             If DV7.Visible = True Then
                 k = 9
-                PintarControl(oBooks, DV7, k)
+                PintarControl(xlBook, DV7, k)
             End If
             If DV8.Visible = True Then
                 k = 10
-                PintarControl(oBooks, DV8, k)
+                PintarControl(xlBook, DV8, k)
             End If
             If DV9.Visible = True Then
                 k = 11
-                PintarControl(oBooks, DV9, k)
+                PintarControl(xlBook, DV9, k)
             End If
             If DV10.Visible = True Then
                 k = 12
-                PintarControl(oBooks, DV10, k)
+                PintarControl(xlBook, DV10, k)
             End If
             If DV11.Visible = True Then
                 k = 13
-                PintarControl(oBooks, DV11, k)
+                PintarControl(xlBook, DV11, k)
             End If
             If DV12.Visible = True Then
                 k = 14
-                PintarControl(oBooks, DV12, k)
+                PintarControl(xlBook, DV12, k)
             End If
             ' This row is filaSUMA - 1, the spacer row directly after the last category. Example:
             ' with filaSUMA = 8 the range is "7:7".
@@ -305,23 +305,23 @@ Partial Public Class frmReport
                 .RowHeight = 7.5
             End With
             ' Hands the workbook to the user. Excel stays open after this method returns.
-            wb.Visible = True
+            xlApp.Visible = True
 
             ' These lines only drop the .NET references. They do not close Excel or the workbook.
-            If Not oBooks Is Nothing Then oBooks = Nothing
-            If Not wb Is Nothing Then wb = Nothing
+            If Not xlBook Is Nothing Then xlBook = Nothing
+            If Not xlApp Is Nothing Then xlApp = Nothing
             If Not xlSheet Is Nothing Then xlSheet = Nothing
         Catch ex As Exception
             ' Restored before the message box so the error is shown under the user's culture.
             ' Finally restores it again, which does no harm.
             CurrentThread.CurrentCulture = cultureAct
             XtraMessageBox.Show("Error exporting data: " & vbCrLf & ex.Message, "360 Analyzer Tool", MessageBoxButtons.OK)
-            If Not oBooks Is Nothing Then
-                If rutaImg <> "" Then oBooks.SaveAs(rutaImg, Microsoft.Office.Interop.Excel.XlFileFormat.xlExcel8)
-                CType(oBooks, Microsoft.Office.Interop.Excel._Workbook).Close()
+            If Not xlBook Is Nothing Then
+                If rutaLibro <> "" Then xlBook.SaveAs(rutaLibro, Microsoft.Office.Interop.Excel.XlFileFormat.xlExcel8)
+                CType(xlBook, Microsoft.Office.Interop.Excel._Workbook).Close()
             End If
-            If Not oBooks Is Nothing Then oBooks = Nothing
-            If Not wb Is Nothing Then wb.Quit() : wb = Nothing
+            If Not xlBook Is Nothing Then xlBook = Nothing
+            If Not xlApp Is Nothing Then xlApp.Quit() : xlApp = Nothing
         Finally
             CurrentThread.CurrentCulture = cultureAct
             ' Resets the wait cursor whether the export succeeded or failed.
