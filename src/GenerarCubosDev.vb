@@ -97,54 +97,54 @@ Partial Public Module GenerarCubosDev
         End If
 
         If is_CC_Range = True Then
-            Dim Impfx As String
-            Impfx = FillSqlTramos("CC", o_interval, "", "")
-            If Impfx = "" Then
+            Dim sqlTramos As String
+            sqlTramos = FillSqlTramos("CC", o_interval, "", "")
+            If sqlTramos = "" Then
                 MsgBox("No sections of CC", MsgBoxStyle.Exclamation, "360 Analyzer Tool")
                 bRes = False
                 Exit Function
             Else
-                sqlCubo = sqlCubo & Impfx & ","
-                GroupG = GroupG & Impfx.Replace("trCCAg=", "") + ","
+                sqlCubo = sqlCubo & sqlTramos & ","
+                GroupG = GroupG & sqlTramos.Replace("trCCAg=", "") + ","
             End If
         End If
 
         If is_CV_Range = True Then
-            Dim Impfx As String
-            Impfx = FillSqlTramos("CV", o_interval, "", "")
-            If Impfx = "" Then
+            Dim sqlTramos As String
+            sqlTramos = FillSqlTramos("CV", o_interval, "", "")
+            If sqlTramos = "" Then
                 MsgBox("No sections of CV", MsgBoxStyle.Exclamation, "360 Analyzer Tool")
                 bRes = False
                 Exit Function
             Else
-                sqlCubo = sqlCubo & Impfx & ","
-                GroupG = GroupG & Impfx.Replace("trCVAg=", "") + ","
+                sqlCubo = sqlCubo & sqlTramos & ","
+                GroupG = GroupG & sqlTramos.Replace("trCVAg=", "") + ","
             End If
         End If
 
         If is_Co2_Range = True Then
-            Dim Impfx As String
-            Impfx = FillSqlTramos("CO2", o_interval, "", "")
-            If Impfx = "" Then
+            Dim sqlTramos As String
+            sqlTramos = FillSqlTramos("CO2", o_interval, "", "")
+            If sqlTramos = "" Then
                 MsgBox("No sections of Co2", MsgBoxStyle.Exclamation, "360 Analyzer Tool")
                 bRes = False
                 Exit Function
             Else
-                sqlCubo = sqlCubo & Impfx & ","
-                GroupG = GroupG & Impfx.Replace("trCo2Ag=", "") + ","
+                sqlCubo = sqlCubo & sqlTramos & ","
+                GroupG = GroupG & sqlTramos.Replace("trCo2Ag=", "") + ","
             End If
         End If
 
         If is_Price_Range = True Then
-            Dim Impfx As String
-            Impfx = FillSqlTramos("PRICE", o_interval, "", "")
-            If Impfx = "" Then
+            Dim sqlTramos As String
+            sqlTramos = FillSqlTramos("PRICE", o_interval, "", "")
+            If sqlTramos = "" Then
                 MsgBox("No sections of Price", MsgBoxStyle.Exclamation, "360 Analyzer Tool")
                 bRes = False
                 Exit Function
             Else
-                sqlCubo = sqlCubo & Impfx & ","
-                GroupG = GroupG & Impfx.Replace("trPrecioAg=", "") + ","
+                sqlCubo = sqlCubo & sqlTramos & ","
+                GroupG = GroupG & sqlTramos.Replace("trPrecioAg=", "") + ","
             End If
         End If
 
