@@ -48,7 +48,7 @@ Partial Public Module GenerarCubosDev
         camposDimension = Split(dimensiones, ",")
         SelectG = ""
         GroupG = ""
-        ContruirSqlFromDimensiones(camposDimension)
+        ConstruirSqlFromDimensiones(camposDimension)
 
         WhereG = ""
         WhereGSinModelo = ""
@@ -514,7 +514,7 @@ Partial Public Module GenerarCubosDev
     ''' Fills SelectG ("expr AS [Dimension],") and GroupG ("expr,") from the quoted dimension names of
     ''' the layout ('Brand', 'Model', ...).
     ''' </summary>
-    Private Sub ContruirSqlFromDimensiones(ByVal camposDimension As Object)
+    Private Sub ConstruirSqlFromDimensiones(ByVal camposDimension As Object)
         For Each obj In camposDimension
             Dim dimension As String = obj.ToString.Replace("'", "")
             Dim expr As String = ExpresionDimension(dimension)
