@@ -14,7 +14,7 @@ Partial Public Module GenerarCubosDev
         Dim sql As New StringBuilder
         ' This quoted, comma-separated country list is pasted into both the invoice filter and the
         ' promotion filter, so both tables always cover the same countries.
-        Dim PII As String = "'ES','GB','FR','DE','IT'"
+        Dim listaPaises As String = "'ES','GB','FR','DE','IT'"
 
         ' The fragments are joined with & and no line breaks, so each clause needs its leading
         ' space. The month key turns a date into 'YYYYMM01' and converts it to DATETIME, so
@@ -35,7 +35,7 @@ Partial Public Module GenerarCubosDev
                        "        Avg(DESCUENTO_TOTAL_EURO) AS descuento_total_euro," &
                        "        Avg(TOTAL_EQUIP_EURO)     AS total_equip_euro INTO   #AutoDeal" &
                        " FROM   autodeal.dbo.facturas" &
-                       " WHERE  PAIS IN (" & PII & " )" &
+                       " WHERE  PAIS IN (" & listaPaises & " )" &
                        "        AND CASE" &
                        "              WHEN fecha_factura IS NOT NULL THEN CONVERT(DATETIME, RIGHT('0000'+CONVERT(VARCHAR(4), Year(FECHA_FACTURA)), 4)" &
                        "                                                                + RIGHT('00'+CONVERT(VARCHAR(2), Month(FECHA_FACTURA)), 2)" &
@@ -107,7 +107,7 @@ Partial Public Module GenerarCubosDev
         ' The table name is inserted as-is and must be a valid table reference.
         sql.AppendLine("FROM   " & UserInfo.tablaPromociones & " p, ")
         sql.AppendLine("       #AutoDeal a ")
-        sql.AppendLine(String.Format("WHERE  p.PAIS IN ({0}) ", PII))
+        sql.AppendLine(String.Format("WHERE  p.PAIS IN ({0}) ", listaPaises))
         ' This is a fixed window. The invoice side has only a lower bound, and the join on FECHA
         ' limits it to this window as well.
         sql.AppendLine("       AND p.FECHA BETWEEN '20130101' AND '20150331' ")
