@@ -488,7 +488,7 @@ Module ChartFxDev
     ''' Joins the column-field display texts with " | ". Total columns return an empty string.
     ''' </summary>
     Private Function GetColumnFieldValueText(ByVal pivotGrid As PivotGridControl, ByVal cellInfo As PivotCellEventArgs) As String
-        Dim dummy As String = ""
+        Dim texto As String = ""
 
         Dim sb As StringBuilder = New StringBuilder()
 
@@ -508,10 +508,10 @@ Module ChartFxDev
                 sb.Remove(sb.Length - separatorString.Length, separatorString.Length)
             End If
 
-            dummy = sb.ToString()
+            texto = sb.ToString()
         End If
 
-        Return dummy
+        Return texto
     End Function
 
 End Module
