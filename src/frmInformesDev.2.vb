@@ -658,7 +658,7 @@ Partial Public Class frmInformesDev
             Dim link As New DevExpress.XtraPrinting.PrintableComponentLink()
             link.Component = pgrid
             If UserInfo.ExportInformacionCubo Then
-                AddHandler link.CreateReportFooterArea, AddressOf printaleComponentLink_CreateReportFooterArea
+                AddHandler link.CreateReportFooterArea, AddressOf printableComponentLink_CreateReportFooterArea
             End If
             composite.Links.Add(link)
             composite.Landscape = True

@@ -86,7 +86,7 @@ Partial Public Class frmInformesDev
                 link.Component = PGrid
                 ' The cube-information footer is added only when the user's setting asks for it.
                 If UserInfo.ExportInformacionCubo Then
-                    AddHandler link.CreateReportFooterArea, AddressOf printaleComponentLink_CreateReportFooterArea
+                    AddHandler link.CreateReportFooterArea, AddressOf printableComponentLink_CreateReportFooterArea
                 End If
 
                 ' The percent bar is toggled once before building the document and once after the
@@ -126,7 +126,7 @@ Partial Public Class frmInformesDev
     ''' This handles CreateReportFooterArea for the Excel export links and draws the cube
     ''' information as a footer.
     ''' </summary>
-    Public Sub printaleComponentLink_CreateReportFooterArea(sender As Object, e As CreateAreaEventArgs)
+    Public Sub printableComponentLink_CreateReportFooterArea(sender As Object, e As CreateAreaEventArgs)
 
         ' The sender is the export link, and its component is the pivot grid being exported. The
         ' member is resolved late-bound.
@@ -292,7 +292,7 @@ Partial Public Class frmInformesDev
                 link.PrintingSystemBase = ps
                 link.Component = PGrid
                 If UserInfo.ExportInformacionCubo Then
-                    AddHandler link.CreateReportFooterArea, AddressOf printaleComponentLink_CreateReportFooterArea
+                    AddHandler link.CreateReportFooterArea, AddressOf printableComponentLink_CreateReportFooterArea
                 End If
 
                 ' The percent bar is flipped for the document build and the export, then flipped

@@ -231,13 +231,13 @@ Partial Public Class frmInformesDev
             grid.SaveCollapsedStateToStream(mstream)
 
             Dim printingSystem As DevExpress.XtraPrinting.PrintingSystem = New DevExpress.XtraPrinting.PrintingSystem()
-            Dim printaleComponentLink As PrintableComponentLink = New PrintableComponentLink()
+            Dim printableComponentLink As PrintableComponentLink = New PrintableComponentLink()
 
-            printingSystem.Links.AddRange(New Object() {printaleComponentLink})
+            printingSystem.Links.AddRange(New Object() {printableComponentLink})
 
-            printaleComponentLink.PrintingSystem = printingSystem
-            printaleComponentLink.PrintingSystemBase = printingSystem
-            printaleComponentLink.Component = grid
+            printableComponentLink.PrintingSystem = printingSystem
+            printableComponentLink.PrintingSystemBase = printingSystem
+            printableComponentLink.Component = grid
 
             ' Native mode exports raw data with grid lines and no footer. Otherwise the footer
             ' with the cube parameters is added only when the user has that export permission.
@@ -260,7 +260,7 @@ Partial Public Class frmInformesDev
             Else
                 'Añadir el footer con los parámetros introducidos por el usuario solo si no es modo nativo y tiene permiso para exportar imformación el cubo.
                 If UserInfo.ExportInformacionCubo Then
-                    AddHandler printaleComponentLink.CreateReportFooterArea, AddressOf printaleComponentLink_CreateReportFooterArea
+                    AddHandler printableComponentLink.CreateReportFooterArea, AddressOf printableComponentLink_CreateReportFooterArea
                 End If
 
             End If
@@ -272,27 +272,27 @@ Partial Public Class frmInformesDev
                 If tienePercentBar() Then
                     MostrarOcultarPercentBar()
                     Try
-                        printaleComponentLink.CreateDocument()
-                        printaleComponentLink.ExportToXlsx(file, xlsxOptions)
+                        printableComponentLink.CreateDocument()
+                        printableComponentLink.ExportToXlsx(file, xlsxOptions)
                     Finally
                         MostrarOcultarPercentBar()
                     End Try
                 Else
-                    printaleComponentLink.CreateDocument()
-                    printaleComponentLink.ExportToXlsx(file, xlsxOptions)
+                    printableComponentLink.CreateDocument()
+                    printableComponentLink.ExportToXlsx(file, xlsxOptions)
                 End If
             Else
                 If tienePercentBar() Then
                     MostrarOcultarPercentBar()
                     Try
-                        printaleComponentLink.CreateDocument()
-                        printaleComponentLink.ExportToXls(file, xlsOptions)
+                        printableComponentLink.CreateDocument()
+                        printableComponentLink.ExportToXls(file, xlsOptions)
                     Finally
                         MostrarOcultarPercentBar()
                     End Try
                 Else
-                    printaleComponentLink.CreateDocument()
-                    printaleComponentLink.ExportToXls(file, xlsOptions)
+                    printableComponentLink.CreateDocument()
+                    printableComponentLink.ExportToXls(file, xlsOptions)
                 End If
             End If
 
@@ -327,18 +327,18 @@ Partial Public Class frmInformesDev
                 Application.DoEvents()
 
                 Dim printingSystem2 As DevExpress.XtraPrinting.PrintingSystem = New DevExpress.XtraPrinting.PrintingSystem()
-                Dim printaleComponentLink2 As PrintableComponentLink = New PrintableComponentLink()
+                Dim printableComponentLink2 As PrintableComponentLink = New PrintableComponentLink()
 
-                printingSystem2.Links.AddRange(New Object() {printaleComponentLink2})
+                printingSystem2.Links.AddRange(New Object() {printableComponentLink2})
 
-                printaleComponentLink2.PrintingSystem = printingSystem2
-                printaleComponentLink2.PrintingSystemBase = printingSystem2
-                printaleComponentLink2.Component = grid
+                printableComponentLink2.PrintingSystem = printingSystem2
+                printableComponentLink2.PrintingSystemBase = printingSystem2
+                printableComponentLink2.Component = grid
 
                 If Not chkNativeMode.Checked Then
                     'Añadir el footer con los parámetros introducidos por el usuario solo si no es modo nativo y tiene permiso para exportar imformación el cubo.
                     If UserInfo.ExportInformacionCubo Then
-                        AddHandler printaleComponentLink2.CreateReportFooterArea, AddressOf printaleComponentLink_CreateReportFooterArea
+                        AddHandler printableComponentLink2.CreateReportFooterArea, AddressOf printableComponentLink_CreateReportFooterArea
                     End If
                 End If
 
@@ -352,27 +352,27 @@ Partial Public Class frmInformesDev
                     If tienePercentBar() Then
                         MostrarOcultarPercentBar()
                         Try
-                            printaleComponentLink2.CreateDocument()
-                            printaleComponentLink2.ExportToXlsx(file2, xlsxOptions)
+                            printableComponentLink2.CreateDocument()
+                            printableComponentLink2.ExportToXlsx(file2, xlsxOptions)
                         Finally
                             MostrarOcultarPercentBar()
                         End Try
                     Else
-                        printaleComponentLink2.CreateDocument()
-                        printaleComponentLink2.ExportToXlsx(file2, xlsxOptions)
+                        printableComponentLink2.CreateDocument()
+                        printableComponentLink2.ExportToXlsx(file2, xlsxOptions)
                     End If
                 Else
                     If tienePercentBar() Then
                         MostrarOcultarPercentBar()
                         Try
-                            printaleComponentLink2.CreateDocument()
-                            printaleComponentLink2.ExportToXls(file2, xlsOptions)
+                            printableComponentLink2.CreateDocument()
+                            printableComponentLink2.ExportToXls(file2, xlsOptions)
                         Finally
                             MostrarOcultarPercentBar()
                         End Try
                     Else
-                        printaleComponentLink2.CreateDocument()
-                        printaleComponentLink2.ExportToXls(file2, xlsOptions)
+                        printableComponentLink2.CreateDocument()
+                        printableComponentLink2.ExportToXls(file2, xlsOptions)
                     End If
                 End If
 
