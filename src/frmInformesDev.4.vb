@@ -24,19 +24,19 @@ Partial Public Class frmInformesDev
                 dlg.InitialDirectory = GetSetting("360 Analyzer Tool", "USUARIO", "DirInformes", My.Computer.FileSystem.SpecialDirectories.MyDocuments)
 
                 If dlg.ShowDialog() = DialogResult.OK Then
-                    Dim formItem As String = dlg.FileName
+                    Dim NombreFich As String = dlg.FileName
                     ' Only the folder is stored, not the file name.
                     Microsoft.VisualBasic.SaveSetting("360 Analyzer Tool", "USUARIO", "DirInformes", System.IO.Path.GetDirectoryName(dlg.FileName))
                     ' Only a name ending in ".xls" goes to the old format; anything else is
                     ' written as XLSX.
-                    If formItem.Substring(formItem.Length - 4, 4) = ".xls" Then
-                        grid.ExportToXls(formItem)
+                    If NombreFich.Substring(NombreFich.Length - 4, 4) = ".xls" Then
+                        grid.ExportToXls(NombreFich)
                     Else
-                        grid.ExportToXlsx(formItem)
+                        grid.ExportToXlsx(NombreFich)
                     End If
                     ' The exported file is passed as the attachment, and the other mail arguments
                     ' are left empty.
-                    SendMail("", "", "", "", "", formItem, True)
+                    SendMail("", "", "", "", "", NombreFich, True)
                 End If
             End If
         Catch ex As Exception
@@ -53,7 +53,7 @@ Partial Public Class frmInformesDev
         dlg.InitialDirectory = GetSetting("360 Analyzer Tool", "USUARIO", "DirInformes", My.Computer.FileSystem.SpecialDirectories.MyDocuments)
 
         If dlg.ShowDialog() = DialogResult.OK Then
-            Dim formItem As String = dlg.FileName
+            Dim NombreFich As String = dlg.FileName
             Microsoft.VisualBasic.SaveSetting("360 Analyzer Tool", "USUARIO", "DirInformes", System.IO.Path.GetDirectoryName(dlg.FileName))
             ' The cursor is reset both in the handler and after the block, so an error still
             ' leaves the default cursor.
@@ -65,8 +65,8 @@ Partial Public Class frmInformesDev
                 If DevTab.Text = "Help" Then Exit Sub
                 Dim grid As DevExpress.XtraPivotGrid.PivotGridControl = DevTab.Controls(0)
                 If Not grid Is Nothing Then
-                    grid.SavePivotGridToFile(formItem, True)
-                    SendMail("", "", "", "", "", formItem, True)
+                    grid.SavePivotGridToFile(NombreFich, True)
+                    SendMail("", "", "", "", "", NombreFich, True)
                 End If
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Critical, "360 Analyzer Tool")
@@ -296,9 +296,9 @@ Partial Public Class frmInformesDev
                 End If
             End If
 
-            Dim workbooks As Microsoft.Office.Interop.Excel.Workbook = xl.Workbooks.Open(file)
+            Dim workbook As Microsoft.Office.Interop.Excel.Workbook = xl.Workbooks.Open(file)
             ' The first sheet holds the export of the grid with its full filter.
-            workbooks.Sheets(1).name = "General"
+            workbook.Sheets(1).name = "General"
             For i As Integer = 0 To UBound(values)
                 PerformStep("Exportando en diferentes hojas")
                 grid.BeginUpdate()
@@ -378,19 +378,19 @@ Partial Public Class frmInformesDev
 
                 ' The temporary workbook's first sheet is moved to the end of the main workbook,
                 ' so it is then the last sheet and is renamed through Sheets.Count.
-                xl.Workbooks.Open(file2).Sheets(1).Move(, workbooks.Sheets(workbooks.Sheets.Count))
+                xl.Workbooks.Open(file2).Sheets(1).Move(, workbook.Sheets(workbook.Sheets.Count))
                 ' Sheet names are cut to 30 characters, inside Excel's 31-character limit. "/" is
                 ' replaced because Excel does not allow it in sheet names.
                 If values(i).ToString.Length > 30 Then
-                    CType(workbooks.Sheets(workbooks.Sheets.Count), Microsoft.Office.Interop.Excel.Worksheet).Name = values(i).Substring(0, 30).ToString.Replace("/", "-")
+                    CType(workbook.Sheets(workbook.Sheets.Count), Microsoft.Office.Interop.Excel.Worksheet).Name = values(i).Substring(0, 30).ToString.Replace("/", "-")
                 Else
-                    CType(workbooks.Sheets(workbooks.Sheets.Count), Microsoft.Office.Interop.Excel.Worksheet).Name = values(i).ToString.Replace("/", "-")
+                    CType(workbook.Sheets(workbook.Sheets.Count), Microsoft.Office.Interop.Excel.Worksheet).Name = values(i).ToString.Replace("/", "-")
                 End If
                 If System.IO.File.Exists(file2) Then System.IO.File.Delete(file2)
             Next
             xl.Workbooks(1).Sheets(1).select()
 
-            workbooks.Save()
+            workbook.Save()
             ' On success Excel is left open and visible for the user. Only the error path quits
             ' it.
             xl.Visible = True
@@ -422,14 +422,14 @@ Partial Public Class frmInformesDev
     Private Function GetColumnFieldValueText(pivotGrid As DevExpress.XtraPivotGrid.PivotGridControl, cellInfo As DevExpress.XtraPivotGrid.PivotCellEventArgs, Optional y As Integer = 0) As String
 
         Dim sb As StringBuilder = New StringBuilder()
-        Dim column_fileds As List(Of DevExpress.XtraPivotGrid.PivotGridField) = pivotGrid.GetFieldsByArea(DevExpress.XtraPivotGrid.PivotArea.DataArea)
+        Dim dataFields As List(Of DevExpress.XtraPivotGrid.PivotGridField) = pivotGrid.GetFieldsByArea(DevExpress.XtraPivotGrid.PivotArea.DataArea)
         ' For a grand-total column, the data field at index y is returned directly only when there
         ' is one column per data field. Otherwise the shared ending is used.
         If cellInfo.ColumnValueType = DevExpress.XtraPivotGrid.PivotGridValueType.GrandTotal Then
-            If pivotGrid.Cells.ColumnCount <> column_fileds.Count Then
-                GoTo NetFrame
+            If pivotGrid.Cells.ColumnCount <> dataFields.Count Then
+                GoTo SharedEnding
             End If
-            sb.Append(column_fileds(y).ToString())
+            sb.Append(dataFields(y).ToString())
             Return sb.ToString
         End If
 
@@ -437,7 +437,7 @@ Partial Public Class frmInformesDev
             sb.Append(cellInfo.GetFieldValue(f))
             sb.Append(Me.separatorString)
         Next f
-NetFrame:
+SharedEnding:
         If (pivotGrid.GetFieldsByArea(DevExpress.XtraPivotGrid.PivotArea.DataArea).Count > 1) Then
             sb.Append(cellInfo.DataField)
         ElseIf sb.Length > 0 Then
