@@ -402,10 +402,10 @@ Partial Public Class frmInformesDev
                 ' restores it, as in the formatted Excel exports.
                 If TienePercentBar() Then
                     MostrarOcultarPercentBar()
-                    ExportSinFormato3(PGrid, "XLS")
+                    ExportSinFormato(PGrid, "XLS")
                     MostrarOcultarPercentBar()
                 Else
-                    ExportSinFormato3(PGrid, "XLS")
+                    ExportSinFormato(PGrid, "XLS")
                 End If
             End If
         Catch ex As Exception
@@ -426,10 +426,10 @@ Partial Public Class frmInformesDev
 
                 If TienePercentBar() Then
                     MostrarOcultarPercentBar()
-                    ExportSinFormato3(PGrid, "XLSX")
+                    ExportSinFormato(PGrid, "XLSX")
                     MostrarOcultarPercentBar()
                 Else
-                    ExportSinFormato3(PGrid, "XLSX")
+                    ExportSinFormato(PGrid, "XLSX")
                 End If
             End If
         Catch ex As Exception
@@ -585,7 +585,7 @@ Partial Public Class frmInformesDev
     ''' per cell row. Totals and grand totals are left out, except the grand total that is the only
     ''' column (no column fields) or row (no row fields). format is "XLS" or "XLSX".
     ''' </summary>
-    Public Sub ExportSinFormato3(ByVal grid As PivotGridControl, ByVal format As String)
+    Public Sub ExportSinFormato(ByVal grid As PivotGridControl, ByVal format As String)
         Dim ext As String = format.ToLower()
         Dim document As New SaveFileDialog
         document.DefaultExt = ext
@@ -600,7 +600,7 @@ Partial Public Class frmInformesDev
         End If
     End Sub
 
-    ''' <summary>Writes the plain table of ExportSinFormato3 to fichero, as XLSX when format is "XLSX", else XLS.</summary>
+    ''' <summary>Writes the plain table of ExportSinFormato to fichero, as XLSX when format is "XLSX", else XLS.</summary>
     Friend Sub EscribirSinFormato(ByVal grid As PivotGridControl, ByVal fichero As String, ByVal format As String)
         Dim rowFields As List(Of PivotGridField) = grid.GetFieldsByArea(PivotArea.RowArea)
         Dim colFields As List(Of PivotGridField) = grid.GetFieldsByArea(PivotArea.ColumnArea)
