@@ -32,10 +32,10 @@ Partial Public Class frmInformesDev
         Try
 
             ' Para la diferencia de cuotas 
-            If CType(e, PivotCustomDrawCellBaseEventArgs).DataField.ToString = "Dif. Cuotas" Then
+            If e.DataField.ToString = "Dif. Cuotas" Then
                 ' The " p" suffix is stripped before conversion. Positive values are drawn green,
                 ' negative red and zero navy.
-                Dim value As Double = CType(CType(e, PivotCustomDrawCellBaseEventArgs).DisplayText.Replace(" p", ""), Double)
+                Dim value As Double = CType(e.DisplayText.Replace(" p", ""), Double)
                 If value > 0 Then
                     e.Appearance.ForeColor = Color.FromArgb(0, 170, 0)
                 ElseIf value < 0 Then
@@ -46,11 +46,11 @@ Partial Public Class frmInformesDev
             End If
 
             ' Para el G.O.P
-            If CType(e, PivotCustomDrawCellBaseEventArgs).DataField.ToString = "GOP" Then
+            If e.DataField.ToString = "GOP" Then
 
                 ' Same colour rule as "Dif. Cuotas", but the display text is converted with
                 ' nothing removed.
-                Dim value As Double = CType(CType(e, PivotCustomDrawCellBaseEventArgs).DisplayText, Double)
+                Dim value As Double = CType(e.DisplayText, Double)
                 If value > 0 Then
                     e.Appearance.ForeColor = Color.FromArgb(0, 170, 0)
                 ElseIf value < 0 Then
@@ -61,14 +61,14 @@ Partial Public Class frmInformesDev
             End If
 
             'Para las graficas por cuotas
-            If CType(e, PivotCustomDrawCellBaseEventArgs).DataField.ToString = "Gr" Then
+            If e.DataField.ToString = "Gr" Then
                 ' The "Gr" cells hold single character codes that are shown in Wingdings. Each of
                 ' the three codes gets its own colour, and any other text keeps the default
                 ' colour.
                 e.Appearance.Font = FuenteGr
                 e.Appearance.TextOptions.HAlignment = HorzAlignment.Center
 
-                Dim value As String = CType(CType(e, PivotCustomDrawCellBaseEventArgs).DisplayText, String)
+                Dim value As String = e.DisplayText
 
                 If value = Chr(241) Then
                     e.Appearance.ForeColor = Color.FromArgb(0, 170, 0)
@@ -173,11 +173,11 @@ Partial Public Class frmInformesDev
         Dim arrPartsCube() As String = cubeInfo.Split(Chr(169))
         Dim i As Integer
         For i = 0 To arrPartsCube.Length - 1
-            Dim pathCube() As String = arrPartsCube(i).ToString.Split(Chr(170))
+            Dim pathCube() As String = arrPartsCube(i).Split(Chr(170))
             ' Entries with an empty name are not listed. If no rows remain, only a message box is
             ' shown.
-            If pathCube(0).ToString <> "" Then
-                oTable.Rows.Add(pathCube(0).ToString, pathCube(1).ToString)
+            If pathCube(0) <> "" Then
+                oTable.Rows.Add(pathCube(0), pathCube(1))
             End If
         Next
 
@@ -234,16 +234,16 @@ Partial Public Class frmInformesDev
             Dim arrPartsCube() As String = grid.Fields.Item("INFORMATION_CUBE").Tag.ToString().Split(Chr(169))
             Dim i As Integer
             For i = 0 To arrPartsCube.Length - 1
-                Dim pathCube() As String = arrPartsCube(i).ToString.Split(Chr(170))
+                Dim pathCube() As String = arrPartsCube(i).Split(Chr(170))
                 ' Only entries with exactly two parts, both non-empty, are written.
                 If pathCube.Length = 2 Then
-                    If pathCube(0).ToString <> "" And pathCube(1).ToString <> "" Then
+                    If pathCube(0) <> "" And pathCube(1) <> "" Then
                         ' A name made only of spaces is joined to its value with a space instead
                         ' of ": ".
-                        If pathCube(0).ToString.Replace(" ", "") <> "" Then
-                            strRes = strRes & pathCube(0).ToString & ": " & pathCube(1).ToString & "    "
+                        If pathCube(0).Replace(" ", "") <> "" Then
+                            strRes = strRes & pathCube(0) & ": " & pathCube(1) & "    "
                         Else
-                            strRes = strRes & pathCube(0).ToString & " " & pathCube(1).ToString & "    "
+                            strRes = strRes & pathCube(0) & " " & pathCube(1) & "    "
                         End If
                         ' The length checked is that of the whole text, not the current line. Once
                         ' it passes 150 characters, every later entry is followed by a line break.
