@@ -63,34 +63,34 @@ Partial Public Class frmInformesDev
                     ' With no drill-down rows no custom value is set.
                     If pdds.RowCount > 0 Then
 
-                        Dim ver As Decimal
+                        Dim ratio As Decimal
                         If xt = 0 Then
                             ' With a zero mmes total the ratio becomes -4.999999999999, which lies
                             ' between the C and D bounds and so is shown as "-".
-                            ver = -4.999999999999D
+                            ratio = -4.999999999999D
                         Else
-                            ver = xp / xt
+                            ratio = xp / xt
                         End If
 
                         ' Cases are tried in order and the first true one wins. Ratios under -100
                         ' reach Case Else and show "-". For example, a TotalEfi sum of -60 over an
                         ' mmes sum of 2 gives -30, band "A".
                         Select Case True
-                            Case ver >= -100 And ver < -25
+                            Case ratio >= -100 And ratio < -25
                                 e.CustomValue = "A" 'Rojo oscuro
-                            Case ver >= -25 And ver < -15
+                            Case ratio >= -25 And ratio < -15
                                 e.CustomValue = "B" 'Rojo -Coral
-                            Case ver >= -15 And CDbl(ver) < -4.999999999999
+                            Case ratio >= -15 And CDbl(ratio) < -4.999999999999
                                 e.CustomValue = "C" 'Naranja Oscuro
-                            Case ver <= 5 And CDbl(ver) >= -4.999999999998
+                            Case ratio <= 5 And CDbl(ratio) >= -4.999999999998
                                 e.CustomValue = "D" 'Amarillo
-                            Case ver <= 15 And ver > 5
+                            Case ratio <= 15 And ratio > 5
                                 e.CustomValue = "E" 'verde claro
-                            Case ver <= 25 And ver > 15
+                            Case ratio <= 25 And ratio > 15
                                 e.CustomValue = "F" 'Verde medio
-                            Case ver > 25
+                            Case ratio > 25
                                 e.CustomValue = "G" 'verde oscuro
-                            Case CDbl(ver) = -4.999999999999
+                            Case CDbl(ratio) = -4.999999999999
                                 e.CustomValue = "-"
 
                             Case Else
