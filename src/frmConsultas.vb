@@ -121,7 +121,7 @@ Public Class frmConsultas
             Dim mispaises As String() = VarProducto.Var_Pais.Split(","c)
             For i As Integer = 0 To mispaises.Length - 1
                 If paises.Length > 0 Then paises = paises & ","
-                paises = paises & "'" & GetNombrePais(mispaises(i).ToString.Replace("'", "")) & "'"
+                paises = paises & "'" & GetNombrePais(mispaises(i).Replace("'", "")) & "'"
             Next
 
             sql = "insert into usrConsultas "
@@ -311,14 +311,14 @@ Public Class frmConsultas
                 UserInfo.consulta.MESHASTA = Replace(ds.Tables("Table").Rows(0)("MESHASTA").ToString, Chr(34), "'")
                 UserInfo.consulta.SHOWALL = Replace(ds.Tables("Table").Rows(0)("SHOWALL").ToString, Chr(34), "'")
                 UserInfo.consulta.TIPOS_PROMOCION = Replace(ds.Tables("Table").Rows(0)("TIPOS_PROMOCION").ToString, Chr(34), "'")
-                UserInfo.consulta.PAISES = Replace(ds.Tables("Table").Rows(0)("PAISES".ToString), Chr(34), "'")
+                UserInfo.consulta.PAISES = Replace(ds.Tables("Table").Rows(0)("PAISES"), Chr(34), "'")
                 UserInfo.consulta.SEGMENTO = Replace(ds.Tables("Table").Rows(0)("SEGMENTOS").ToString, Chr(34), "'")
                 UserInfo.consulta.MARCA = Replace(ds.Tables("Table").Rows(0)("MARCAS").ToString, Chr(34), "'")
                 UserInfo.consulta.MODELO = Replace(ds.Tables("Table").Rows(0)("MODELOS").ToString, Chr(34), "'")
                 UserInfo.consulta.BODYTYPE = Replace(ds.Tables("Table").Rows(0)("BODYTYPE").ToString, Chr(34), "'")
                 UserInfo.consulta.FUEL = Replace(ds.Tables("Table").Rows(0)("FUEL").ToString, Chr(34), "'")
                 UserInfo.consulta.NUMPUERTAS = Replace(ds.Tables("Table").Rows(0)("PUERTAS").ToString, Chr(34), "'")
-                UserInfo.consulta.TRACCION = Replace(ds.Tables("Table").Rows(0)("TRACCION".ToString), Chr(34), "'")
+                UserInfo.consulta.TRACCION = Replace(ds.Tables("Table").Rows(0)("TRACCION"), Chr(34), "'")
                 UserInfo.consulta.MODELYEAR = Replace(ds.Tables("Table").Rows(0)("MODELYEAR").ToString, Chr(34), "'")
                 UserInfo.consulta.CO2 = Replace(ds.Tables("Table").Rows(0)("CO2").ToString, Chr(34), "'")
                 UserInfo.consulta.CC = Replace(ds.Tables("Table").Rows(0)("CC").ToString, Chr(34), "'")
@@ -424,8 +424,8 @@ Public Class frmConsultas
                     If InStr("Dev_LstAñoDesde,Dev_LstMesDesde,Dev_LstAñoHasta,Dev_LstMesHasta", lst.Name) = 0 Then
                         lst.Items.Add(item)
                     End If
-                    Dim inidice As Integer = lst.FindStringExact(item)
-                    If inidice >= 0 Then lst.SetSelected(inidice, True)
+                    Dim indice As Integer = lst.FindStringExact(item)
+                    If indice >= 0 Then lst.SetSelected(indice, True)
                 Next
                 lst.EndUpdate()
             End If
