@@ -13,7 +13,7 @@ Public Module Declaraciones
     Public Structure TUserInfo
         Public IdUser, PassUser, Empresa As String
         Public tablaPromociones, tablaProducto, segmentoColumn, marcasAccess As String
-        Public accessCanales, accessBasketsAdmin, acessOnlyAboveTheLine As Boolean
+        Public accessCanales, accessBasketsAdmin, accessOnlyAboveTheLine As Boolean
         Public accessMysteryShopping As String
         Public ExportNombreColumnas, ExportInformacionCubo As Boolean
         Public Euro5_FechaHastaAvailable As String
@@ -85,7 +85,7 @@ Public Module Declaraciones
             .accessCanales = CBool(r("accessCanales"))
             .accessBasketsAdmin = CBool(r("accessBasketsAdmin"))
             .accessMysteryShopping = r("accessMysteryShopping").ToString
-            .acessOnlyAboveTheLine = CBool(r("acessOnlyAboveTheLine"))
+            .accessOnlyAboveTheLine = CBool(r("accessOnlyAboveTheLine"))
             .Tema = r("Tema").ToString
             .OpcionGraficosInforme = CBool(r("OpcionGraficosInforme"))
         End With

@@ -335,7 +335,7 @@ Partial Public Module GenerarCubosDev
             If VarProducto.Var_Publi <> "" Then
                 SqlPromo &= " And PUBLI In (" & VarProducto.Var_Publi & ") "
             End If
-            If UserInfo.acessOnlyAboveTheLine Then SqlPromo &= " And PUBLI=1 "
+            If UserInfo.accessOnlyAboveTheLine Then SqlPromo &= " And PUBLI=1 "
 
             '************************ FIN DE NO MYSTERY SHOPPING  *********************************************************************************
         End If

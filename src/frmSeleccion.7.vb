@@ -355,7 +355,7 @@ Partial Public Class frmSeleccion
         Sql = Sql & " 		FROM " & UserInfo.tablaPromociones & " P "
         Sql = Sql & " 		WHERE "
         Sql = Sql & String.Format("  PAIS IN( '{0}')", datosBaskets(0))
-        If UserInfo.acessOnlyAboveTheLine = True Then
+        If UserInfo.accessOnlyAboveTheLine = True Then
             Sql = Sql & " and PUBLI=1 "
         End If
         Sql = Sql & String.Format(" 		AND FECHA BETWEEN '{0}' AND '{1}' AND", VarConsultas.FechaDesdeFormat2, VarConsultas.FechaHastaFormat2)
@@ -401,7 +401,7 @@ Salida:
         Sql &= " SELECT M.MARCA, AVG(M.MAT) AS MAT, " & String.Join(" + ", From t In tipos Select "isnull(SUM(M." & t & "),0)") & " AS APB INTO #apb"
         Sql &= String.Format(" FROM {0} M WHERE M.PAIS='{1}' AND M.ID IN (SELECT ID FROM #baskets)", UserInfo.tablaPromociones, Replace(datosBaskets(0), "'", "''"))
         Sql &= String.Format(" AND M.FECHA BETWEEN '{0}' AND '{1}'", VarConsultas.FechaHastaFormat.ToString("yyyyMM01", Globalization.CultureInfo.InvariantCulture), VarConsultas.FechaHastaFormat2)
-        If UserInfo.acessOnlyAboveTheLine Then Sql &= " AND M.PUBLI=1"
+        If UserInfo.accessOnlyAboveTheLine Then Sql &= " AND M.PUBLI=1"
         Sql &= " GROUP BY M.ID, M.FECHA, M.MARCA"
         Sql &= " SELECT a.MARCA AS Brand, o.ORDEN, SUM(a.APB*a.MAT) / SUM(a.MAT) AS [APB (€)] INTO " & table
         Sql &= " FROM #apb a, #tempOrden o WHERE o.MARCA = a.MARCA GROUP BY a.MARCA, o.ORDEN HAVING SUM(a.MAT) > 0"

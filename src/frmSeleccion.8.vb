@@ -212,14 +212,14 @@ Partial Public Class frmSeleccion
     End Sub
     ''' <summary>
     ''' Rebuilds the promotion filter menu. Clearing it first stops entries from repeating on
-    ''' reload. Users with acessOnlyAboveTheLine get only "Yes".
+    ''' reload. Users with accessOnlyAboveTheLine get only "Yes".
     ''' </summary>
     Private Sub CargarBelowLine()
         Me.BarBelow.ItemLinks.Clear()
         Dim bbi As New DevExpress.XtraBars.BarButtonItem()
 
         ' adding links to the Items Menu 
-        If Not Declaraciones.UserInfo.acessOnlyAboveTheLine Then
+        If Not Declaraciones.UserInfo.accessOnlyAboveTheLine Then
             With bbi
                 .Caption = "All"
                 .Tag = 99
@@ -246,7 +246,7 @@ Partial Public Class frmSeleccion
         AddHandler bbi.ItemClick, AddressOf popBarBelowClick
         Me.BarBelow.AddItem(bbi)
 
-        If Not Declaraciones.UserInfo.acessOnlyAboveTheLine Then
+        If Not Declaraciones.UserInfo.accessOnlyAboveTheLine Then
             ' The "Choose" placeholder gets a real tag and colour only the first time. The caption
             ' is set either way.
             If BarBelow.Caption = "Choose" Then
