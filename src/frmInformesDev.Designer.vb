@@ -105,7 +105,7 @@ Partial Class frmInformesDev
         Me.FaTabStripItem1 = New FarsiLibrary.Win.FATabStripItem()
         CType(Me.BarManager1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
-        ' The split container with the report tabs and the chart group (frmInformesDev.2.designer.vb).
+        ' The split container with the report tabs and the chart group (frmInformesDev.Controles.Designer.vb).
         CrearControlesInforme()
         '
         'ImageMedidaCubo

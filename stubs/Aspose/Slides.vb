@@ -1,6 +1,6 @@
 ' Stand-in for Aspose.Slides (Presentation, ISlide, AutoShape and what a picture on a slide needs:
-' Presentation.Images.AddImage and Shapes.AddPictureFrame), as frmSeleccion.3.vb uses it to fill the PPTX
-' report template. It edits the real .pptx with DocumentFormat.OpenXml and saves it.
+' Presentation.Images.AddImage and Shapes.AddPictureFrame), as frmSeleccion.MenusYPPTX.vb uses it to fill
+' the PPTX report template. It edits the real .pptx with DocumentFormat.OpenXml and saves it.
 ' Shapes(i) counts the slide's shapes in document order (shapes, pictures, frames, groups, connectors);
 ' positions and sizes are in points, as in Aspose. TextFrame.Text splits paragraphs at vbCr / vbLf and keeps
 ' the first paragraph's and run's formatting.

@@ -1,5 +1,5 @@
 ' Stand-in for DevExpress.Spreadsheet (the DevExpress Office File API workbook: IWorkbook, Worksheet, Range,
-' DeleteMode), as frmSeleccion.4.vb - .6.vb use it to fill the Excel report templates.
+' DeleteMode), as the basket reports of frmSeleccion use it to fill the Excel report templates.
 ' It works on a real workbook held by ClosedXML; .xls files are read and written with NPOI (XlsConvert).
 ' Rows and columns are 0-based here, as in DevExpress. Cell values come back as CellValue (ToString of an
 ' empty cell is ""). Load and save with New Workbook(), LoadDocument(file or stream or bytes) and

@@ -4,7 +4,7 @@
 ' CreateObject("Excel.Application") makes one. Setting Application.Visible = True stands for "show Excel to
 ' the user": every open workbook is saved - to its own file if it has one, else as BookN.xlsx in the user's
 ' Documents folder (Environment.SpecialFolder.MyDocuments), where the user finds it.
-' Worksheet and Range members are what frmReport.vb / frmInformesDev.4.vb call (mostly late-bound); settings
+' Worksheet and Range members are what frmReport.vb / frmInformesDev.ExportarHojas.vb call (mostly late-bound); settings
 ' that only a reader of the workbook would see are write-only.
 Imports System.IO
 Imports System.Runtime.InteropServices
