@@ -28,14 +28,14 @@ Partial Public Class frmSeleccion
             End With
             popupMenu.AddItem(boton)
 
-            Dim boton_reset_price As New BarButtonItem
-            With boton_reset_price
+            Dim boton_list_price As New BarButtonItem
+            With boton_list_price
                 .Tag = "List Price"
                 .Caption = "List Price"
                 .Name = "List Price"
                 .Glyph = My.Resources.price_info_512
             End With
-            popupMenu.AddItem(boton_reset_price)
+            popupMenu.AddItem(boton_list_price)
         End If
 
         Dim query As String = "SELECT distinct b.COD_PAIS,b.ID_BASKET,b.MARCA,b.MODELO,b.BASKET FROM BASKETS_DEF b,usrEmpresasBasketsUsuarios e,usrMercados m,BASKETS_MOD mod where b.MARCA=e.MARCA_BASKET and m.Mercados= b.COD_PAIS and m.IdUser =e.IdUser AND b.COD_PAIS=mod.COD_PAIS and b.ID_BASKET=mod.ID_BASKET"
@@ -156,9 +156,9 @@ Partial Public Class frmSeleccion
     End Sub
 
     Private Function CargarSubMenuBasket(ByRef PopUp As PopupMenu, MyTag As String, MyCaption As String, MyName As String, Optional beginGroup As Boolean = False) As BarSubItem
-        Dim menuPais As New BarSubItem() With {.Tag = MyTag, .Caption = MyCaption, .Name = MyName}
-        PopUp.AddItem(menuPais)
-        Return menuPais
+        Dim Submenu As New BarSubItem() With {.Tag = MyTag, .Caption = MyCaption, .Name = MyName}
+        PopUp.AddItem(Submenu)
+        Return Submenu
     End Function
 
     Private Function CargarSubMenuBasket(ByRef PopUp As BarSubItem, MyTag As String, MyCaption As String, MyName As String, Optional beginGroup As Boolean = False) As BarSubItem
@@ -173,9 +173,9 @@ Partial Public Class frmSeleccion
             PopUp.AddItem(boton_static)
         End If
 
-        Dim menuPais As New BarSubItem() With {.Tag = MyTag, .Caption = MyCaption, .Name = MyName}
-        PopUp.AddItem(menuPais)
-        Return menuPais
+        Dim Submenu As New BarSubItem() With {.Tag = MyTag, .Caption = MyCaption, .Name = MyName}
+        PopUp.AddItem(Submenu)
+        Return Submenu
     End Function
 
     Private Sub chkBaskets_CheckedChanged(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles chkBaskets.CheckedChanged
