@@ -85,7 +85,7 @@ Public Module Declaraciones
             .accessCanales = CBool(r("accessCanales"))
             .accessBasketsAdmin = CBool(r("accessBasketsAdmin"))
             .accessMysteryShopping = r("accessMysteryShopping").ToString
-            .accessOnlyAboveTheLine = CBool(r("accessOnlyAboveTheLine"))
+            .accessOnlyAboveTheLine = CBool(r("acessOnlyAboveTheLine"))
             .Tema = r("Tema").ToString
             .OpcionGraficosInforme = CBool(r("OpcionGraficosInforme"))
         End With

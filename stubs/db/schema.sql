@@ -57,7 +57,7 @@ CREATE TABLE usrusuarios (
   marcasaccess text NOT NULL DEFAULT '',          -- 'SEAT','FORD' or '' for every brand
   accesscanales boolean NOT NULL DEFAULT false, accessbasketsadmin boolean NOT NULL DEFAULT false,
   accessmysteryshopping text NOT NULL DEFAULT '%', -- '%' all, 'Sin acceso' none, else client types
-  accessonlyabovetheline boolean NOT NULL DEFAULT false,
+  acessonlyabovetheline boolean NOT NULL DEFAULT false,
   tema text, opciongraficosinforme boolean NOT NULL DEFAULT false);
 CREATE TABLE usraccesspromos (iduser text, dimmed text);             -- promotion types the user sees
 CREATE TABLE usrsegmentos (iduser text, segmento text, posseg int);  -- segments and their order
