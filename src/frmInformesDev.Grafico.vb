@@ -163,15 +163,15 @@ Partial Public Class frmInformesDev
     Private Sub CheckEdit1_CheckedChanged(sender As Object, e As EventArgs) Handles chkMostrarValoresPorc.CheckedChanged
         Try
 
-            Dim diagram As XYDiagram = CType(ChartDev.Diagram, XYDiagram)
+            Dim diagram As XYDiagram = TryCast(ChartDev.Diagram, XYDiagram)
             If chkMostrarValoresPorc.Checked = True Then
-                diagram.AxisY.Label.TextPattern = "{V:0.00%}"
+                If diagram IsNot Nothing Then diagram.AxisY.Label.TextPattern = "{V:0.00%}"
 
                 ChartDev.SeriesTemplate.LegendTextPattern = "{V:0.00%}"
                 ChartDev.SeriesTemplate.Label.TextPattern = "{V:0.00%}"
 
             Else
-                diagram.AxisY.Label.TextPattern = "{V:n}"
+                If diagram IsNot Nothing Then diagram.AxisY.Label.TextPattern = "{V:n}"
                 ChartDev.SeriesTemplate.LegendTextPattern = "{V:n}"
                 ChartDev.SeriesTemplate.Label.TextPattern = "{V:n}"
             End If

@@ -410,6 +410,7 @@ Public Class ReportWindowTests
             Dim vista = TryCast(inf.ChartDev.Series(0).View, DevExpress.XtraCharts.LineSeriesView)
             Assert.NotNull(vista)
             Assert.Single(vista.Indicators)
+            Assert.Empty(Mensajes(Sub() inf.CmbChart.SelectedItem = "Pie"))
         Finally
             inf.chkMedMovil.Checked = False
             inf.ChkSeries.Checked = False
